@@ -1836,7 +1836,7 @@ namespace Chart
             _minYForBoxes.Add(MinY);
             if (AxisYAutoRange)
             {
-                if (_chartView == enumChartView.Points)
+                if (_chartView == enumChartView.LinePlot)
                 {
                     for (int i = 0; i < Series[indexS].SeriesData.Count; i++)
                     {
@@ -1864,7 +1864,7 @@ namespace Chart
                 MinY = Min;
                 _minsY = MinY > 0 ? MinY : 1;
             }
-            if (_chartView == enumChartView.Points)
+            if (_chartView == enumChartView.LinePlot)
                 FindMinMaxX(indexS);
         }
 
@@ -2120,7 +2120,7 @@ namespace Chart
           // Resets the left border on every paint before MarkingYScale widens it.
           PixelRectWidth1 = spForSmallBorder;
           PixelRectWidth2 = Panel.Location.X - Consts;
-          if (ChartView == enumChartView.Points)
+          if (ChartView == enumChartView.LinePlot)
           {
             FindHvLength(PixelRectWidth2, PixelRectWidth1, GraphicsHeight - spForSmallBorder,
                          spForSmallBorder);
@@ -2198,7 +2198,7 @@ namespace Chart
             // Shifts the plot right by the widest Y label. FindFontSizes resets PixelRectWidth1 on
             // each paint, so the shift is not added twice.
             PixelRectWidth1 += _wFont;
-            if (ChartView == enumChartView.Points)
+            if (ChartView == enumChartView.LinePlot)
             {
               FindHvLength(PixelRectWidth2, PixelRectWidth1, GraphicsHeight - spForSmallBorder,
                              spForSmallBorder);
@@ -2224,7 +2224,7 @@ namespace Chart
                   MaxY = MaxZoomY;
                   FindCoef();
                 }
-                if (ChartView == enumChartView.Points)
+                if (ChartView == enumChartView.LinePlot)
                 {
                   if (MinY != MaxY)
                   {
@@ -2258,7 +2258,7 @@ namespace Chart
               }
               if (_flagFloat)
               {
-                if (ChartView == enumChartView.Points)
+                if (ChartView == enumChartView.LinePlot)
                   MarkingFloat(GraphicsHeight - spForSmallBorder, spForSmallBorder, PixelRectWidth1);
                 else
                   MarkingFloat(GraphicsHeight - BorderForBoxPlot, spForSmallBorder, PixelRectWidth1);
@@ -2267,7 +2267,7 @@ namespace Chart
             if (_rBLog.Checked)
             {
                 if(_flagFloat)
-                 if (ChartView == enumChartView.Points)
+                 if (ChartView == enumChartView.LinePlot)
                 {
                     MarkingLog(GraphicsHeight - spForSmallBorder, spForSmallBorder, PixelRectWidth1);
                 }
@@ -2279,7 +2279,7 @@ namespace Chart
             }
             if(_rBLog.Checked )
             {
-               if (ChartView == enumChartView.Points)
+               if (ChartView == enumChartView.LinePlot)
                 {
                     MarkingLog(GraphicsHeight - spForSmallBorder, spForSmallBorder, PixelRectWidth1);
                 }
@@ -2467,9 +2467,9 @@ namespace Chart
             string str = Inscription;
             _inscSize = (int) g.MeasureString(str, myFont).Width;
             g.DrawString(Inscription, myFontSize, myBrushHeader, (PixelRectWidth1 + HLength / 2) - (_inscSize / 2), 3);
-            if (ChartView == enumChartView.Points)
+            if (ChartView == enumChartView.LinePlot)
               g.DrawString(AxisXUnits, myFontSize,myBrushName,PixelRectWidth2 + 5,GraphicsHeight - SpForSmallBorder -7); // Рисование единиц измерения
-            if (!Fg && !FDrawing && ChartView == enumChartView.Points)
+            if (!Fg && !FDrawing && ChartView == enumChartView.LinePlot)
                 DrawDatumLine(g);
             if (!Fg && ChartView == enumChartView.BarGraph)
                 DrawDatumLine(g);
@@ -2491,7 +2491,7 @@ namespace Chart
                     FindCoef();
                 }
             }
-            if (ChartView == enumChartView.Points)
+            if (ChartView == enumChartView.LinePlot)
             {
               if (_fForZoom)
               {
@@ -2527,7 +2527,7 @@ namespace Chart
                             }
                         }
 
-                      if (_masPoint.Length > 1 && ChartView == enumChartView.Points)
+                      if (_masPoint.Length > 1 && ChartView == enumChartView.LinePlot)
                             g.DrawLines(pen, _masPoint);
                         if (_fForZoom == false && _masPoint.Length > 1 && ChartView == enumChartView.BarGraph)
                         {
@@ -2661,7 +2661,7 @@ namespace Chart
                                        new PointF(TextMarkingX[i].Marking, TextMarkingX[i].MarkingEnd - 5)};
                   g.DrawLines(pen, markings);
                   string str = TextMarkingX[i].Text;
-                  if(_chartView == enumChartView.Points)
+                  if(_chartView == enumChartView.LinePlot)
                   {
                       if (FlagDraw)//Удаляем наезжание текста
                           g.DrawString(str, myFont, brushName, TextMarkingX[i].Marking - g.MeasureString(str, myFont).Width / 2, GraphicsHeight - SpForSmallBorder + Consts);
@@ -2948,7 +2948,7 @@ namespace Chart
             if ((Flag) && (Fg))
             {
                 MarkingYScale(SpForSmallBorder, g);//Маркировка по оси Y
-                if (ChartView == enumChartView.Points)
+                if (ChartView == enumChartView.LinePlot)
                 {
                     if (MinX != MaxX)
                         MarkingXScale(PixelRectWidth1, PixelRectWidth2, GraphicsHeight - SpForSmallBorder);
@@ -3057,7 +3057,7 @@ namespace Chart
         #region Events
         private void Chart_MouseMove(object sender, MouseEventArgs e)
         {
-            if (ChartView == enumChartView.Points)
+            if (ChartView == enumChartView.LinePlot)
             {
 
               if (_mIsDragging && e.Button == MouseButtons.Left)
