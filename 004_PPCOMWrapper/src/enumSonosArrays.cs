@@ -1,6 +1,6 @@
 namespace PP_COM_Wrapper
 {
-    public enum __MIDL___MIDL_itf_PSoCProgrammerCOM_0000_0001 : int
+    public enum enumSonosArrays : int
     {
         /// <summary>
         /// Values are distinct bits so regions combine with bitwise OR.

@@ -1,0 +1,7 @@
+namespace PP_COM_Wrapper
+{
+    public enum enumFrequencies : int
+    {
+        SWV_CLK_24MHz = 24,
+    }
+}

@@ -1,0 +1,6 @@
+namespace PP_COM_Wrapper
+{
+    public enum enumHexFileType : int
+    {
+    }
+}
