@@ -786,6 +786,15 @@ public class AxCoolBar : AxHost
     }
 
 
+    public delegate void __CoolBar_OLECompleteDragEventHandler(object sender, AxComCtl3.__CoolBar_OLECompleteDragEvent e);
+    public delegate void __CoolBar_OLEDragDropEventHandler(object sender, AxComCtl3.__CoolBar_OLEDragDropEvent e);
+    public delegate void __CoolBar_OLEDragOverEventHandler(object sender, AxComCtl3.__CoolBar_OLEDragOverEvent e);
+    public delegate void __CoolBar_OLEGiveFeedbackEventHandler(object sender, AxComCtl3.__CoolBar_OLEGiveFeedbackEvent e);
+    public delegate void __CoolBar_OLESetDataEventHandler(object sender, AxComCtl3.__CoolBar_OLESetDataEvent e);
+    public delegate void __CoolBar_OLEStartDragEventHandler(object sender, AxComCtl3.__CoolBar_OLEStartDragEvent e);
+    public delegate void __CoolBar_MouseMoveEventHandler(object sender, AxComCtl3.__CoolBar_MouseMoveEvent e);
+    public delegate void __CoolBar_MouseDownEventHandler(object sender, AxComCtl3.__CoolBar_MouseDownEvent e);
+    public delegate void __CoolBar_MouseUpEventHandler(object sender, AxComCtl3.__CoolBar_MouseUpEvent e);
     public delegate void __CoolBar_HeightChangedEventHandler(object sender, AxComCtl3.__CoolBar_HeightChangedEvent e);
 
 
