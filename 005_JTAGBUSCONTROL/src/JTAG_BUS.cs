@@ -410,6 +410,7 @@ namespace JTAG_BUS_CONTROL
                             if ((newIR < 1) || (newIR > Max_IR_DR))
                             {
                                 errorProvider.SetError(maskedTextBoxIR, errorMessage);
+                                return;
                             }
                             else
                             {
