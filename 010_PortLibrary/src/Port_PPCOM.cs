@@ -76,6 +76,7 @@ namespace PortLibrary
                 if (!found)
                 {
                     strError = "Incorrect 'param' structure found!";
+                    return -1;
                 }
 
                 // This is an unboxing cast, so the value must be a boxed int. A long, byte or
@@ -103,6 +104,7 @@ namespace PortLibrary
             catch
             {
                 strError = "Incorrect 'param' structure found!";
+                return -1;
             }
 
             return 0;
@@ -117,7 +119,7 @@ namespace PortLibrary
         {
             // The result code and error text come straight from the COM object, and the same holds
             // for the other single-call methods below.
-            return m_ppcom.SetProtocol(protocol, out strError);
+            return m_ppcom.SetProtocol((PP_COM_Wrapper.enumInterfaces)protocol, out strError);
         }
         /// <summary>
         /// Sets Power supply as per the library used
@@ -300,7 +302,7 @@ namespace PortLibrary
         /// <returns>0=success..-1=fail</returns>
         public override int I2C_SetSpeed(enum_I2CSpeed speed, out string strError)
         {
-            return m_ppcom.I2C_SetSpeed(speed, out strError);
+            return m_ppcom.I2C_SetSpeed((PP_COM_Wrapper.enumI2Cspeed)speed, out strError);
         }
         /// <summary>
         /// Configures the SPI bus of the device as per the library 
@@ -313,7 +315,7 @@ namespace PortLibrary
         /// <returns>0=success..-1=fail</returns>
         public override int SPI_ConfigureBus(enum_SpiBitOrder BitOrder, enum_SpiMode mode, int freq, Byte[] extra, out string strError)
         {
-            return m_ppcom.SPI_ConfigureBus(BitOrder, mode, freq, extra, out strError);
+            return m_ppcom.SPI_ConfigureBus((PP_COM_Wrapper.enumSpiBitOrder)BitOrder, (PP_COM_Wrapper.enumSpiMode)mode, freq, extra, out strError);
         }
         /// <summary>
         /// Transfers data over the Port SPI bus as per the PPCOM library
