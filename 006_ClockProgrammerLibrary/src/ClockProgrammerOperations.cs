@@ -1266,7 +1266,7 @@ namespace ClockProgrammerLibrary
                 }
                 else if (m_ActiveDevice.deviceFamily == (int)devicefamilyInfo.CYFLEXO_OUTSIDE)
                 {
-                    devSize = 32 + 2 + 1 + 7;
+                    devSize = 0x18 + 0x09 + 7;
                 }
                 else
                 {
