@@ -3390,7 +3390,7 @@ namespace ProgrammerLibrary
 
                 bool bNvlProgrammed2 = false;
                 // program WO NVL
-                result = ProgramNvlArrays(enumSonosArrays.ARRAY_NVL_WO, out bNvlProgrammed2);
+                result = ProgramNvlArrays(enumSonosArrays.ARRAY_NVL_WO_LATCHES, out bNvlProgrammed2);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
