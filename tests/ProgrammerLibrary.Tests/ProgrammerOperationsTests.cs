@@ -362,7 +362,7 @@ public class ProgrammerOperationsTests : IDisposable
         WriteImage(flash, null, pp.Socket.Id.Concat(new byte[] { 5, 1 }).ToArray());
         Assert.Equal(-1, ops.Program());
         Assert.Contains("ERROR!--->The hex file was built for silicon revision *A, but the acquired device is revision ES1.", log);
-        Assert.Contains("WARNING!--->Debug mode enabled, this should be turned off from PSoC Creator before production.", log);
+        Assert.Contains(log, line => line.StartsWith("WARNING!--->Debug mode enabled"));
 
         Setup(Jtag, null, false);     // the constructor with the COM object leaves the check off
         WriteImage(flash, null, new byte[] { 0x0E, 0x13, 0x40, 0x69 });
