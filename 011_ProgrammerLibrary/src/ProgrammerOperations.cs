@@ -3678,8 +3678,7 @@ namespace ProgrammerLibrary
         /// <summary>
         /// For each unprotected row that fails verification, rebuilds the row from the hex file and
         /// writes it. The user data goes first, followed by its ECC bytes when ECC is on. hexOffset
-        /// restarts at 0 for each array, so the hex data is read as if every array started at
-        /// offset 0.
+        /// runs on across the arrays, as they follow each other in the hex image.
         /// </summary>
         int PSoC3_PatchInternal(out int protectedBlocks, out int matchedBlocks, out int distinctBlocks)
         {
@@ -3698,6 +3697,7 @@ namespace ProgrammerLibrary
 
             int dataCounter = 0;
             bool bSizeComplete = false;
+            int hexOffset = 0;
 
             System.Array arrays = (oSonosArrays as System.Array);
             for (int findex = arrays.GetLowerBound(1); findex <= arrays.GetUpperBound(1); findex++)
@@ -3715,7 +3715,6 @@ namespace ProgrammerLibrary
                 if (!SUCCEEDED(result))
                     return result;
                 byte[] protection = data as byte[];
-                int hexOffset = 0;
 
                 for (int rindex = 0; rindex < rowsPerArray; rindex++)
                 {
