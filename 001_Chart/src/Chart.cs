@@ -248,8 +248,8 @@ namespace Chart
         /// </summary>
         public bool AxisYAutoRange
         {
-            get { return _fixedMinMax; }
-            set { _fixedMinMax = value; }
+            get { return !_fixedMinMax; }
+            set { _fixedMinMax = !value; }
         }
 
         /// <summary>
@@ -478,6 +478,7 @@ namespace Chart
                 MakeAllMath();
             if (AutoRepaint) _flagDrawPoint = false;
             _checkBoxSelectAll.CheckedChanged -= CheckBoxSelectAllCheckedChanged;
+            _checkBoxSelectAll.Checked = CheckBox.TrueForAll(c => c.Checked);
             _checkBoxSelectAll.CheckedChanged += CheckBoxSelectAllCheckedChanged;
             Invalidate();
         }
@@ -630,6 +631,7 @@ namespace Chart
         {
             int countOfSeries = cSeries.Length;
             Series.Clear();
+            _logPoint.Clear();
             CheckBox.Clear();
             _label.Clear();
             Panel.Controls.Clear();
@@ -1377,7 +1379,7 @@ namespace Chart
             _saveMarking.Points.Clear();
             TextMarkingX.Clear();
             Small_markingX.Clear();
-            tst=MakeAllCalculateForMarking(MinX,MaxX,_multipleX,_wFontX,DeltaX, XCoef, width);
+            tst=MakeAllCalculateForMarking(MinX,MaxX,_multipleX,_wFontX,DeltaX, XCoef, width, 1);
             FillTextMarkingX(tst.Points, tst.Coefic, tst.CountBetween, tst.Value, widths, height);
             _saveMarking = new SaveMarking();
             for (int i = 0; i < TextMarkingX.Count; i++)
@@ -1549,7 +1551,7 @@ namespace Chart
             TextMarkingY.Clear();
             Small_markingY.Clear();
             if (MinY != MaxY)
-              big = MakeAllCalculateForMarking(MinY, MaxY, _multipleY, _hFont, 2, YCoef, height);
+              big = MakeAllCalculateForMarking(MinY, MaxY, _multipleY, _hFont, 2, YCoef, height, -1);
             else
             {
                 // A single-value series gets one label at mid-height. The step of VLength/2+25
@@ -1574,9 +1576,10 @@ namespace Chart
     /// <param name="delta">Расстояние между маркерами в количестве символов (внутренний коэффициент)</param>
     /// <param name="coefs">коэффициент отображения координаты</param>
     /// <param name="size">Длина рабочей области, соответствующая координате Y</param>
+    /// <param name="direction">Direction of the axis in pixels: 1 to the right (X), -1 upwards (Y)</param>
     /// <returns>Возвращает структуру необходимых маркировочных элементов</returns>
     private Marking MakeAllCalculateForMarking(double minNum, double maxNum, int multiples, int fonts,
-                                                                    int delta, double coefs, int size)
+                                                                    int delta, double coefs, int size, int direction)
     {
       Marking marking = new Marking();
         #region 
@@ -1593,6 +1596,7 @@ namespace Chart
             }
             else
             {
+                marking.DistanceToBegin = direction * (multiples - minNum % multiples) * coefs;
                 marking.Points = (float) (size + marking.DistanceToBegin);
                 if (AxisYAutoRange)
                   marking.Coefic = (float) (minNum + (multiples - (minNum%multiples)));
@@ -1792,6 +1796,7 @@ namespace Chart
         /// <returns>Индекс серии</returns>
         private int FindIndex(string name)
         {
+            _serieIndex = -1;
             for (int i = 0; i < Series.Count; i++)
             {
                 // There is no break, so when names repeat the last match wins.
@@ -1968,8 +1973,8 @@ namespace Chart
             _powMin = Math.Round(log);
             if (_powMin > log)
                 _powMin--;
-            // When MinY is zero or negative, the scale starts at 10^0 = 1.
-            if (MinY <= 0)
+            // When MinY is below 1, the scale starts at 10^0 = 1.
+            if (MinY < 1)
                 _powMin = 0;
         }
 
@@ -2042,7 +2047,6 @@ namespace Chart
             _multipleLog = Consts;
             MinPower();
             MaxPower();
-            // The decade bounds are cast to int, so a fractional decade such as 10^-1 becomes 0.
             _maxesY = (int)Math.Pow(10, _powMax);
             _minesY = (int)Math.Pow(10, _powMin);
             FindLPixel();
@@ -2902,7 +2906,7 @@ namespace Chart
                 using (mf = new Metafile(stream, hdc, rect, MetafileFrameUnit.Pixel, emfType))//Получаем объект метафайла, определенного размера, типа и возможностью записи
                 {
                     refGraphics.ReleaseHdc(hdc);//Освобождаем контекст
-                    Graphics gdi = Graphics.FromImage(mf);//Получаем графическую область из метафайла
+                    using Graphics gdi = Graphics.FromImage(mf);//Получаем графическую область из метафайла
                     gdi.PageUnit = GraphicsUnit.Pixel;//Единица измерения графики - пiкселы
                     DrawAllControls(gdi, width, height);//Рисуем все необходимые дополнительные компоненты
                 }

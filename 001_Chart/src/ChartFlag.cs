@@ -314,6 +314,7 @@ namespace Chart
         public override void DrawToBitmap(int width, int height, out Bitmap bmp)
         {
             // The base draws the chart; the flags are then painted over the same bitmap.
+            FindDrawingFlags();
             base.DrawToBitmap(width, height, out bmp);
 
             // The Graphics created here is not disposed; the bitmap is owned by the caller.
@@ -347,8 +348,9 @@ namespace Chart
                     // The HDC is released before drawing begins, because the Graphics it came from
                     // cannot be drawn on while the HDC is held.
                     g.ReleaseHdc(hdc);
-                    Graphics gmf = Graphics.FromImage(mf);
+                    using Graphics gmf = Graphics.FromImage(mf);
                     gmf.PageUnit = GraphicsUnit.Pixel;
+                    FindDrawingFlags();
                     // Chart content is drawn first and the flags on top, the same order as on
                     // screen.
                     DrawAllControls(gmf, width, height);
@@ -463,6 +465,20 @@ namespace Chart
             // The drawing flags are worked out before base.OnPaint because the base drawing reads
             // them.
             Graphics g = e.Graphics;
+            FindDrawingFlags();
+            base.OnPaint(e);
+            //Если стандартный график, то продолжаем.
+            if ((this.ChartView == enumChartView.LinePlot) )
+            {
+                DrawFlags(g);
+            }
+        }
+
+        /// <summary>
+        /// Works out which of flags and points are drawn; the screen paint and the exports read it.
+        /// </summary>
+        private void FindDrawingFlags()
+        {
             this.FFlagDrawing = false;
             this.FDrawing = false; 
             //Проверка на то, показывать ли одомандов
@@ -515,12 +531,6 @@ namespace Chart
                 {
                     this.FDrawing = false;
                 }
-            base.OnPaint(e);
-            //Если стандартный график, то продолжаем.
-            if ((this.ChartView == enumChartView.LinePlot) )
-            {
-                DrawFlags(g);
-            }
         }
 
         /// <summary>
@@ -557,6 +567,8 @@ namespace Chart
                     }
                 }
             }
+            //Ищем минимальное и максимальное значение
+            FindMinMax();
             if (Flag_Series != null)
             {
                 // Если выбран DrawFlags(), то производим ее отрисовку...
@@ -596,8 +608,6 @@ namespace Chart
                     VLength + 6);
             }
             //Отрисовка линий для одомандов.
-            //Ищем минимальное и максимальное значение
-            FindMinMax();
             //Цикл, перебирающий все серии одомандов.
             for (int i = 0; i < Flag_Series.Count; i++)
             {
@@ -614,8 +624,6 @@ namespace Chart
                     //координаты одомандов.
                     masPoint[j].X = 0;
                     masPoint[j].Y = 0;
-                    // DecPoints also changes SeriesData X values, so the stored data is changed by
-                    // drawing.
                     this.DecPoints(j, i);
                 }
                 //Если видимосьтьть одомандов и DrawFlags() выбранна
@@ -661,22 +669,6 @@ namespace Chart
             {
                 masPoint[jt].Y = 23;
             }
-            //Выравнивание одомандов относительно друг друга.
-            if (jt > 1 && jt < Flag_Series[i].SeriesData.Count - 1)
-            {
-                if (Flag_Series[i].SeriesData[jt].Y == false &&
-                    Flag_Series[i].SeriesData[jt + 1].Y == true)
-                {
-                    Flag_Series[i].SeriesData[jt].X =
-                        Flag_Series[i].SeriesData[jt + 1].X;
-                }
-                if (Flag_Series[i].SeriesData[jt].Y == true &&
-                    Flag_Series[i].SeriesData[jt + 1].Y == false)
-                {
-                    Flag_Series[i].SeriesData[jt + 1].X =
-                        Flag_Series[i].SeriesData[jt].X;
-                }
-            }
             //Вычисление координаты одомандов по Х.
             if (this.MinZoomX == 0)
             {
@@ -704,6 +696,20 @@ namespace Chart
                         (int)(this.PixelRectWidth1 + this.HLength);
                     if (Flag_Series[i].SeriesData[jt].X < this.MinZoomX) this.masPoint[jt].X =
                         this.PixelRectWidth1;
+                }
+            }
+            //Выравнивание одомандов относительно друг друга (на рисунке, данные серии не меняются).
+            if (jt > 2)
+            {
+                if (Flag_Series[i].SeriesData[jt - 1].Y == false &&
+                    Flag_Series[i].SeriesData[jt].Y == true)
+                {
+                    masPoint[jt - 1].X = masPoint[jt].X;
+                }
+                if (Flag_Series[i].SeriesData[jt - 1].Y == true &&
+                    Flag_Series[i].SeriesData[jt].Y == false)
+                {
+                    masPoint[jt].X = masPoint[jt - 1].X;
                 }
             }
         }
