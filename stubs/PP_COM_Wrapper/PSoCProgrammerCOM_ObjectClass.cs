@@ -12,8 +12,10 @@ namespace PP_COM_Wrapper
         const int S_OK = 0;
         const int E_FAIL = -1;
 
+        /// <summary>The programmers attached to this machine; each new object finds them.</summary>
+        public static string[] Attached = { "PROGRAMMER/0001" };
         /// <summary>The programmers on this machine, as GetPorts lists them.</summary>
-        public string[] Ports = { "PROGRAMMER/0001" };
+        public string[] Ports = (string[])Attached.Clone();
         /// <summary>Bytes 0..5 of the capabilities; byte 3: 0x01, 0x02 chip families, byte 4: 0x20 RX8.</summary>
         public byte[] Capabilities = { 0, 0, 0, 0x03, 0x20, 0 };
         public string Version = "Programmer stand-in 1.0";
