@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic
-Imports Microsoft.VisualBasic.Compatibility
 Imports System
 Imports System.Drawing
 
@@ -75,7 +74,7 @@ Friend Class BootLoader
 		If EnterBootloader() = 0 Then
 
 			'Program Each Block
-			While i < EndBlock
+			While i <= RecordNum - 3
 				Dim BlockNumber As UInt32 = Val("&H" & Mid(BootloaderRecords(i), 21, 4))
 				' Any failed block abandons the run before the checksum and exit records are sent.
 				If WriteBlock(i) = 1 Then
@@ -235,7 +234,7 @@ CmdWrChecksum_Click_Error:
 
 		'Find Block Index in the Data Packets Array
 		'Run Through each record until we find the blocknum
-		While i < EndBlock
+		While i <= RecordNum - 3
 			BlockNumber = Val("&H" & Mid(BootloaderRecords(i), 21, 4))
 			If BlockNumber = Block Then
 				Exit While
@@ -243,6 +242,10 @@ CmdWrChecksum_Click_Error:
 			i = i + 1
 		End While
 
+		If i > RecordNum - 3 Then
+			MsgBox("Block Does Not Appear in Download File")
+			Exit Sub
+		End If
 
 		' A single-block write is followed straight away by exit and reset, so the bootloader must
 		' already have been entered.
@@ -250,11 +253,6 @@ CmdWrChecksum_Click_Error:
 			TextBox1.AppendText("Exit Bootloader " & ControlChars.CrLf)
 			BootError = ExitBootloader()
 			If BootError = 0 Then StatusBar.Items(0).Text = "Write Successful" : StatusBar.Refresh()
-		End If
-
-		If i = EndBlock Then
-			MsgBox("Block Does Not Appear in Download File")
-			Exit Sub
 		End If
 
 CmdWrBlock_Click_Exit:
@@ -345,6 +343,21 @@ CmdWrBlock_Click_Error:
 		End If
 
 		End
+	End Sub
+
+	Private Sub FileOpenMenu_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+		If CommonDialog1Open.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+			OpenBootFile(CommonDialog1Open.FileName)
+		End If
+	End Sub
+
+	''' <summary>
+	''' Reads the boot file's text into OutputString, shows its path and parses it.
+	''' </summary>
+	Friend Sub OpenBootFile(ByVal FileName As String)
+		OutputString = System.IO.File.ReadAllText(FileName)
+		LblFileName.Text = FileName
+		FileParser()
 	End Sub
 
 	''' <summary>
@@ -729,6 +742,8 @@ CmdWrBlock_Click_Error:
 					StatusBar.Refresh()
 					WriteBlock = 0
 				End If
+			Else
+				WriteBlock = 1
 			End If
 		End If
 	End Function
@@ -769,6 +784,8 @@ CmdWrBlock_Click_Error:
 					StatusBar.Refresh()
 					WriteChecksum = 0
 				End If
+			Else
+				WriteChecksum = 1
 			End If
 		End If
 	End Function
@@ -804,6 +821,8 @@ CmdWrBlock_Click_Error:
 					StatusBar.Refresh()
 					EnterBootloader = 1
 				End If
+			Else
+				EnterBootloader = 1
 			End If
 		End If
 	End Function
@@ -835,6 +854,8 @@ CmdWrBlock_Click_Error:
 					StatusBar.Refresh()
 					ExitBootloader = 1
 				End If
+			Else
+				ExitBootloader = 1
 			End If
 		End If
 	End Function
