@@ -738,7 +738,7 @@ CmdWrBlock_Click_Error:
 						StatusBar.Refresh()
 					End If
 				Else
-					StatusBar.Items(0).Text = "Write Block " & BlockNumber & " Successful"
+					StatusBar.Items(0).Text = "Write Block " & BlockNumberStr & " Successful"
 					StatusBar.Refresh()
 					WriteBlock = 0
 				End If

@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Threading
@@ -141,11 +142,15 @@ Public Class BootLoaderTests
 	<Fact>
 	Public Sub WriteBlockRewritesTheLastBlock()
 		Connect()
+		Form.OpenBootFile(BootFile(4, 5, &H30))
 		Form.CmdAuto.PerformClick()
 		Form.CmdEnterBootLoader.PerformClick()
-		Form.TxtBlock.Text = "2"
+		Dim Shown As New List(Of String)
+		AddHandler Form.StatusBar.Items(0).TextChanged, Sub() Shown.Add(Status)
+		Form.TxtBlock.Text = "30"
 		Form.CmdWriteBlock.PerformClick()
 		Assert.Equal("Write Successful", Status)
+		Assert.Contains("Write Block 0030 Successful", Shown)
 	End Sub
 
 	<Fact>
