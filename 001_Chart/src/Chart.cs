@@ -569,12 +569,13 @@ namespace Chart
             for (int i = 0; i < Series.Count; i++)
             {
                 CheckBox[i].AutoSize = true;
-                CheckBox[i].Location = new System.Drawing.Point(Consts, CheckBox[Series.Count - 1].Size.Height * i);
+                // Rows are placed as AddCheckBox places them, the first at y 5.
+                CheckBox[i].Location = new System.Drawing.Point(Consts, 3 + (CheckBox[i].Size.Height + 3) * (i + 1) - Panel.VerticalScroll.Value - 15);
                 CheckBox[i].BackColor = SystemColors.ControlLightLight;
                 Panel.Controls.Add(CheckBox[i]);
 
                 _label[i].AutoSize = true;
-                _label[i].Location = new System.Drawing.Point(55-Panel.HorizontalScroll.Value, CheckBox[Series.Count - 1].Size.Height * i);
+                _label[i].Location = new System.Drawing.Point(55-Panel.HorizontalScroll.Value, CheckBox[i].Location.Y);
                 _label[i].BackColor = SystemColors.ControlLightLight;
                 Panel.Controls.Add(_label[i]);
 
@@ -682,8 +683,7 @@ namespace Chart
         {
             string sname = name;
             int i = FindIndex(sname);
-            RemoveSeries(i);
-            return true;
+            return RemoveSeries(i);
         }
 
         /// <summary>
@@ -2081,9 +2081,9 @@ namespace Chart
             if (_flagDrawPoint)
             {
 
-                // Saved labels are reused only when both bounds have grown, as when data scrolls
-                // to the right. Any other change rebuilds the X labels.
-                if (MinX > _saveMarking.MinMark && MaxX > _saveMarking.MaxMark)
+                // Saved labels are reused only when both bounds have grown by the same amount, as
+                // when data scrolls to the right. Any other change rebuilds the X labels.
+                if (MinX > _saveMarking.MinMark && MaxX - MinX == _saveMarking.MaxMark - _saveMarking.MinMark)
                 {
                     // GetMarking can throw on an empty label list or a non-numeric label text; the
                     // fallback recomputes the labels in full.
@@ -2202,6 +2202,7 @@ namespace Chart
             // Shifts the plot right by the widest Y label. FindFontSizes resets PixelRectWidth1 on
             // each paint, so the shift is not added twice.
             PixelRectWidth1 += _wFont;
+            MakeAllMath();
             if (ChartView == enumChartView.LinePlot)
             {
               FindHvLength(PixelRectWidth2, PixelRectWidth1, GraphicsHeight - spForSmallBorder,
@@ -2209,7 +2210,6 @@ namespace Chart
             }
             else
             {
-                MakeAllMath();
                 FindHvLength(PixelRectWidth2, PixelRectWidth1, GraphicsHeight - BorderForBoxPlot,
                              spForSmallBorder);
             }
@@ -2217,17 +2217,16 @@ namespace Chart
             if (_rBDec.Checked)
             {
               _multipleY = FindMultiple(_hFont, 2, _inttY);
+              if (_fForZoom)
+              {
+                MinX = MinZoomX;
+                MinY = MinZoomY;
+                MaxX = MaxZoomX;
+                MaxY = MaxZoomY;
+                FindCoef();
+              }
               if (_flagFloat == false)
               {
-                MakeAllMath();
-                if (_fForZoom)
-                {
-                  MinX = MinZoomX;
-                  MinY = MinZoomY;
-                  MaxX = MaxZoomX;
-                  MaxY = MaxZoomY;
-                  FindCoef();
-                }
                 if (ChartView == enumChartView.LinePlot)
                 {
                   if (MinY != MaxY)
@@ -2355,7 +2354,9 @@ namespace Chart
                         }
                     }
                 }
-
+                // The bar view's axis and baseline sit BorderForBoxPlot above the bottom.
+                if (ChartView == enumChartView.BarGraph)
+                    _masPoint[jt].Y -= BorderForBoxPlot - SpForSmallBorder;
 
             }
             //Вычисления координат для зуммированного графика

@@ -119,6 +119,7 @@ namespace ChartTests
             Assert.Equal(0, c.GetPointCountMax());
             Assert.True(c.RemoveSeries("a"));
             Assert.Equal("b", c.All.Single().Name);
+            Assert.Equal(5, c.Boxes[0].Location.Y); // the legend row where CreateSeries puts the first
             Assert.False(c.RemoveSeries(3));
             c.RemoveAllSeries();
             Assert.Empty(c.All);
@@ -132,7 +133,7 @@ namespace ChartTests
             Assert.True(c.Add("b", new[] { 1 }));
             Assert.False(c.Add("typo", new[] { 7 }));
             Assert.False(c.DelFirstPoint("typo", 1));
-            c.RemoveSeries("typo");
+            Assert.False(c.RemoveSeries("typo"));
             Assert.Equal(new[] { "a", "b" }, c.All.Select(s => s.Name));
             Assert.Equal(1, c.GetSeriePointCount("b"));
         }
@@ -214,11 +215,13 @@ namespace ChartTests
         public void AFixedRangeUsesMinAndMax()
         {
             var c = WithSeries(0, 100, 50);
+            Shot(c);
             c.AxisYAutoRange = false;
             c.Max = 200;
             var p = Pixels(Shot(c), Color.Green);
             Assert.InRange(p.Min(q => q.Y), 196, 204);
             Assert.InRange(p.Max(q => q.Y), 371, 377);
+            Assert.Equal(("0", "200"), (c.LabelsY[0].Text, c.LabelsY.Last().Text)); // from the first paint
         }
 
         [Fact]
@@ -252,30 +255,36 @@ namespace ChartTests
         [Fact]
         public void BarViewDrawsABarPerShownSeries()
         {
-            var c = WithSeries(1, 5, 2);
+            var c = WithSeries(1, 5, 20);
             c.CreateSeries("b", Color.Blue);
-            c.Add("b", new[] { 4, 4, 4 });
+            c.Add("b", new[] { 4, 4, 10 });
             c.ChartView = enumChartView.BarGraph;
             var red = Pixels(Shot(c), Color.Red);
             var columns = red.Select(q => q.X).Distinct().OrderBy(x => x).ToList();
             Assert.Equal(2, columns.Zip(columns.Skip(1), (a, b) => b - a).Count(d => d > 1) + 1);
+            // Each bar reaches the height where the axis reads the series' last value.
+            TextMarking l0 = c.LabelsY[0], l1 = c.LabelsY[1];
+            double AxisY(double v) => l0.Marking + (v - double.Parse(l0.Text)) * (l1.Marking - l0.Marking) / (double.Parse(l1.Text) - double.Parse(l0.Text));
+            Assert.InRange(red.Where(q => q.X < columns[0] + 5).Min(q => q.Y), AxisY(20) - 2, AxisY(20) + 2);
+            Assert.InRange(red.Where(q => q.X > columns.Last() - 5).Min(q => q.Y), AxisY(10) - 2, AxisY(10) + 2);
         }
 
         [Fact]
         public void LeftDragZoomsAndRightDragPans()
         {
-            var c = WithSeries(0, 100, 50, 20, 80, 0, 100, 50, 20, 80, 60);
+            var c = WithSeries(20, 22, 25, 24, 28, 30, 27, 26, 24, 23, 25); // labels a unit apart: a fractional step
             using var form = new Form { ClientSize = new Size(W, H) };
             form.Controls.Add(c);
             form.Show();
             c.Refresh();
-            int x0 = (int)c.PixelX(20), x1 = (int)c.PixelX(60), y0 = (int)c.PixelY(80), y1 = (int)c.PixelY(20);
+            int x0 = (int)c.PixelX(20), x1 = (int)c.PixelX(60), y0 = (int)c.PixelY(28), y1 = (int)c.PixelY(23);
             c.Mouse(MouseButtons.Left, x0, y0, down: true);
             c.Mouse(MouseButtons.Left, x1, y1, up: true);
             c.Mouse(MouseButtons.None, x1, y1);
-            Assert.Equal((20, 60, 20.0, 80.0), c.Zoom);
+            Assert.Equal((20, 60, 23.0, 28.0), c.Zoom);
             Shot(c);
             Assert.Equal("20", c.LabelsX[0].Text);
+            Assert.Equal(("23", "28"), (c.LabelsY[0].Text, c.LabelsY.Last().Text));
             int x = (int)c.PixelX(40), dx = (int)(c.PixelX(50) - c.PixelX(40));
             c.Mouse(MouseButtons.Right, x, 200, down: true);
             c.Mouse(MouseButtons.Right, x + dx, 200, up: true);
@@ -289,9 +298,9 @@ namespace ChartTests
             c.Add("a", new[] { 1, 5, 2 });
             flags = new CFlagSeries { Name = "f", cl = Color.Orange, Visible = true };
             Assert.True(c.Flag_CreateSerie(new[] { flags }));
-            c.Flag_Add(0, new[] { 0, 10, 20 }, false);
-            c.Flag_Add(0, new[] { 30, 40 }, true);
-            c.Flag_Add(0, new[] { 50, 60 }, false);
+            c.Flag_Add(0, new[] { 100, 110, 120 }, false); // far right of the series' X 0..2
+            c.Flag_Add(0, new[] { 130, 140 }, true);
+            c.Flag_Add(0, new[] { 150, 160 }, false);
             c.Flag_Amplitude = 20;
             return c;
         }
@@ -325,8 +334,8 @@ namespace ChartTests
         {
             var c = WithFlags(out _);
             Shot(c);
-            Assert.Equal("0", c.LabelsX[0].Text);
-            Assert.Equal("60", c.LabelsX.Last().Text);
+            Assert.Equal("100", c.LabelsX[0].Text);
+            Assert.Equal("160", c.LabelsX.Last().Text);
             foreach (var l in c.LabelsX)
                 Assert.InRange(l.Marking - c.PixelX(double.Parse(l.Text)), -1.5, 1.5);
         }
@@ -337,7 +346,7 @@ namespace ChartTests
             var c = WithFlags(out CFlagSeries flags);
             Shot(c);
             Shot(c);
-            Assert.Equal(new[] { 0, 10, 20, 30, 40, 50, 60 }, flags.SeriesData.Select(p => p.X));
+            Assert.Equal(new[] { 100, 110, 120, 130, 140, 150, 160 }, flags.SeriesData.Select(p => p.X));
         }
     }
 }
