@@ -76,11 +76,9 @@ namespace RegMp3Service
             version = new Version("1.0.0.0");
             fSilent = false;
 
-            string cmdLine = Environment.CommandLine;
-
-            // Splitting on quotes as well as spaces strips the quotes around the program path, so
+            // The runtime's own argument list keeps a quoted program path with spaces as one item, so
             // str[0] is the program and the arguments follow.
-            string[] str = cmdLine.Split(new char[] { ' ', '\"' }, StringSplitOptions.RemoveEmptyEntries);
+            string[] str = Environment.GetCommandLineArgs();
             if (str.Length < 3)
                 return false;
             //str[0] - program to start

@@ -86,6 +86,19 @@ namespace RegMp3Service.Tests
         }
 
         [Fact]
+        public void RegserverRunsFromAFolderWithASpace()
+        {
+            Install("3.11.0.703");
+            string folder = Directory.CreateDirectory(Path.Combine(dir, "Program Files")).FullName;
+            foreach (string file in new[] { "RegMp3Service.exe", "PP_ComLib_Wrapper.dll" })
+                File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file), Path.Combine(folder, file));
+
+            Run("mono", "\"" + Path.Combine(folder, "RegMp3Service.exe") + "\" /regserver 3.11 /s");
+
+            Assert.Equal("/service", Log("3.11.0.703"));
+        }
+
+        [Fact]
         public void RunningServiceIsStoppedFirst()
         {
             Install("3.11.0.703");
