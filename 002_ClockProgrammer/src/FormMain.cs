@@ -130,6 +130,7 @@ namespace Clock_Programmer
 					System.Windows.Forms.MessageBoxButtons.OK,
 					System.Windows.Forms.MessageBoxIcon.Error );
 				Application.Exit();
+				return;
 			}
 			fStartedSuccessfully = true;
 
