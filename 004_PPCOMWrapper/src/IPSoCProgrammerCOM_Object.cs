@@ -731,6 +731,9 @@ public interface IPSoCProgrammerCOM_Object {
 		[MarshalAs(UnmanagedType.Struct)] out object data,
 		[MarshalAs(UnmanagedType.BStr)] out string strError);
 
+	// The server's member with DispId 607 is not declared here; this gap keeps its vtable slot,
+	// so that the members after it stay in the server's slots.
+	void _VtblGap1_1();
 
 	[MethodImpl(MethodImplOptions.InternalCall)]
 	[DispId(608)]

@@ -544,6 +544,9 @@ namespace PP_COM_Wrapper {
         [MethodImplAttribute(MethodImplOptions.InternalCall)]
         public virtual extern int PSoC4_ReadRow([In()] int rowID, [MarshalAs(UnmanagedType.Struct)] out object data, [MarshalAs(UnmanagedType.BStr)] out string strError) ;
         
+        [MethodImplAttribute(MethodImplOptions.InternalCall)]
+        public virtual extern void _VtblGap1_1() ;
+        
         [DispId(608)]
         [MethodImplAttribute(MethodImplOptions.InternalCall)]
         public virtual extern int PSoC4_ReadProtection([MarshalAs(UnmanagedType.Struct)] out object flashProtect, [MarshalAs(UnmanagedType.Struct)] out object chipProtect, [MarshalAs(UnmanagedType.BStr)] out string strError) ;
