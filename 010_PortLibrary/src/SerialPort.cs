@@ -551,7 +551,7 @@ namespace PortLibrary
 			Baud_57600 = 57600,
 			Baud_115200 = 115200,
 			Baud_230400 = 230400,
-			Baud_256000 = 460800,
+			Baud_256000 = 256000,
 			Baud_921600 = 921600
 		}
 
@@ -819,8 +819,7 @@ namespace PortLibrary
 				return E_FAIL;
 			}
 
-			// The LineSpeed value is used directly as the baud rate. Baud_256000 therefore sends
-			// 460800.
+			// The LineSpeed value is used directly as the baud rate.
 			dcby.BaudRate = (uint)serSettings.baud;
 			dcby.ByteSize = (byte)serSettings.dataBits;
 

@@ -156,6 +156,13 @@ namespace PortLibrary.Tests
             Assert.Equal(921600, rates[12]);
         }
 
+        [Fact]
+        public void LineSpeedsAreTheRatesTheyName()
+        {
+            foreach (SerialPort.LineSpeed speed in Enum.GetValues(typeof(SerialPort.LineSpeed)))
+                Assert.Equal("Baud_" + (int)speed, speed.ToString());
+        }
+
         static Dictionary<string, object> SerialParams() => new Dictionary<string, object>
         {
             { RX8_Settings.key_BITS_PER_SEC, "115200" }, { RX8_Settings.key_DATA_BITS, 8 },
