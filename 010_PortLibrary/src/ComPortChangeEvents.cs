@@ -133,7 +133,8 @@ namespace PortLibrary
             // which takes the same lock.
             lock (this)
             {
-                if (m_monitorThread == null)
+                // A thread that ended on its own cannot start again, so a new one takes its place.
+                if (m_monitorThread == null || !m_monitorThread.IsAlive)
                 {
                     ThreadStart ts = new ThreadStart(MonitorThread);
 

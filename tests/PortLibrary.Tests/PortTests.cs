@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using Microsoft.Win32;
 using PortLibrary;
 using PP_COM_Wrapper;
@@ -250,6 +251,21 @@ namespace PortLibrary.Tests
             }
             Assert.Equal(new[] { "COM10", "COM3" }, SerialPort.GetPorts().OrderBy(s => s));
             Assert.Equal(new[] { "COM10", "COM3" }, ComPortChangeEvents.GetPortNames().OrderBy(s => s));
+        }
+
+        [Fact]
+        public void WatcherStartsAgainAfterItEndedOnItsOwn()
+        {
+            Registry.LocalMachine.DeleteSubKeyTree(@"HARDWARE\DEVICEMAP\SERIALCOMM", false);
+            var watcher = new ComPortChangeEvents();
+            watcher.Start();
+            // With no key to watch, the thread ends by itself.
+            for (int i = 0; i < 500 && watcher.Monitoring; i++)
+                Thread.Sleep(10);
+            Assert.False(watcher.Monitoring);
+
+            watcher.Start();
+            watcher.Stop();
         }
     }
 }
