@@ -132,9 +132,9 @@ namespace PortLibrary
 		private bool Open (string portName, bool overlapped, out string strError)
 		{
 			strError = "";
-			// IsOpen matches on m_portName, so an open port is closed before a new handle replaces
-			// m_portHandle.
-			if (IsOpen ())
+			// A handle still held is closed before a new one replaces m_portHandle, also when the
+			// device has gone and IsOpen reads the port as closed.
+			if (m_portHandle != IntPtr.Zero)
 			{
 				ClosePort ();
 			}
@@ -870,10 +870,12 @@ namespace PortLibrary
 			// This clears any pending comm error state before cancelling. Its result is not
 			// checked.
 			ClearCommError (m_portHandle, out nErrors, out comStat);
+			// CancelIo fails once the device has gone; the handle is closed all the same.
+			int result = S_OK;
 			if (CancelIo (m_portHandle) == false) // Cancel any pending I/O
 			{
-				m_LastError = "Failed to close port.";
-				return E_FAIL;
+				m_LastError = "Failed to cancel pending I/O.";
+				result = E_FAIL;
 			}
 
 			if (CloseHandle (m_portHandle) == false)
@@ -889,7 +891,7 @@ namespace PortLibrary
 			// Resetting the handle to zero makes IsOpen report closed without probing the port.
 			m_portHandle = IntPtr.Zero;
 
-			return S_OK;
+			return result;
 		}
 		/// <summary>
 		/// Discards all characters from the output or input buffer of a specified communications resource (port).
