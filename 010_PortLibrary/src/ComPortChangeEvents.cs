@@ -97,13 +97,13 @@ namespace PortLibrary
 
                     for (int i = 0; i < valueNames.Length; i++)
                     {
-                        // A value that is not a string makes this cast throw. The empty catch then
-                        // ends the scan, and the ports collected so far are still returned.
-                        string val = (string)key.GetValue(valueNames[i]);
+                        // A value removed since the listing, or one that is not a string, is
+                        // skipped and the scan goes on.
+                        string val = key.GetValue(valueNames[i]) as string;
 
                         // Only names starting with COM count. The match is case-sensitive, so
                         // "com3" is left out.
-                        if (val.StartsWith("COM"))
+                        if (val != null && val.StartsWith("COM"))
                         {
                             result.Add(val);
                         }
@@ -259,11 +259,12 @@ namespace PortLibrary
 
                         if (!found) // A COM-port has been arrived
                         {
-                            if (DeviceArrived != null)
+                            DeviceChangedHandler arrived = DeviceArrived;
+                            if (arrived != null)
                             {
                                 // Handlers run on the monitor thread, not on the thread that
                                 // called Start. Arrivals are raised before removals.
-                                DeviceArrived(ports_new[i]);
+                                arrived(ports_new[i]);
                             }
                         }
                     }
@@ -284,9 +285,10 @@ namespace PortLibrary
 
                         if (!found) // A COM-port has been removed
                         {
-                            if (DeviceRemoved != null)
+                            DeviceChangedHandler removed = DeviceRemoved;
+                            if (removed != null)
                             {
-                                DeviceRemoved(m_ports_prev[i]);
+                                removed(m_ports_prev[i]);
                             }
                         }
                     }

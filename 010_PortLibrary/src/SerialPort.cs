@@ -116,9 +116,13 @@ namespace PortLibrary
 
 		~SerialPort ()
 		{
-			// The finalizer stops the watcher but does not close m_portHandle.
+			// The finalizer stops the watcher and closes a handle still held.
 			m_msgRS232.Stop ();
 			m_msgRS232 = null;
+			if (m_portHandle != IntPtr.Zero)
+			{
+				ClosePort ();
+			}
 		}
 		#endregion
 		#region Internal function(s)
@@ -677,19 +681,21 @@ namespace PortLibrary
 
 		private void m_msgRS232_DeviceArrived (string portName)
 		{
-			// Handlers are read without a local copy, so a removal between the null check and the
-			// call can leave a null delegate to invoke.
-			if (e != null)
+			// Handlers are read once into a local copy, so a removal on another thread between the
+			// null check and the call cannot leave a null delegate to invoke.
+			DeviceChangedHandler handler = e;
+			if (handler != null)
 			{
-				e (portName);
+				handler (portName);
 			}
 		}
 
 		private void m_msgRS232_DeviceRemoved (string portName)
 		{
-			if (f != null)
+			DeviceChangedHandler handler = f;
+			if (handler != null)
 			{
-				f (portName);
+				handler (portName);
 			}
 		}
 
