@@ -659,6 +659,8 @@ namespace Chart
             {
                 Series.Add(cSeries[i]);
                 _logPoint.Add(new LogPoint());
+                foreach (var p in cSeries[i].SeriesData)
+                    _logPoint[i].Log.Add(p.Y);
                 CheckBox checkBox = AddCheckBox(cSeries[i].Name, cSeries[i].Cl,false);
                 checkBox.Checked = true;
             }
@@ -1556,7 +1558,7 @@ namespace Chart
             {
                 // A single-value series gets one label at mid-height. The step of VLength/2+25
                 // pushes any second label above the plot.
-                big.Points = Height - SpForSmallBorder -VLength/2;
+                big.Points = GraphicsHeight - SpForSmallBorder -VLength/2;
                 big.Coefic = MinY;
                 big.Value = 0;
                 big.CountBetween = VLength/2+25;
@@ -1670,7 +1672,7 @@ namespace Chart
             }
             else
             {
-                big.Points = Height - SpForSmallBorder - VLength / 2;
+                big.Points = GraphicsHeight - SpForSmallBorder - VLength / 2;
                 big.Coefic = MinY;
                 big.Value = 0;
                 big.CountBetween = VLength / 2 + 25;
@@ -2545,17 +2547,17 @@ namespace Chart
                                 // A bar runs from the baseline to the last point of the series. A
                                 // bar above the plot is cut at y 25; one below the baseline
                                 // shrinks to 3 px.
-                                if ((_masPoint[_masPoint.Length - 1].Y <= Height - BorderForBoxPlot + 3) && (_masPoint[_masPoint.Length - 1].Y >= SpForSmallBorder))
+                                if ((_masPoint[_masPoint.Length - 1].Y <= GraphicsHeight - BorderForBoxPlot + 3) && (_masPoint[_masPoint.Length - 1].Y >= SpForSmallBorder))
                                 {
-                                 g.DrawLine(penBoxPlot, x, Height - BorderForBoxPlot + 3, x, _masPoint[_masPoint.Length - 1].Y);
+                                 g.DrawLine(penBoxPlot, x, GraphicsHeight - BorderForBoxPlot + 3, x, _masPoint[_masPoint.Length - 1].Y);
                                 }
                                 else if (_masPoint[_masPoint.Length - 1].Y < SpForSmallBorder)
                                 {
-                                    g.DrawLine(penBoxPlot, x, Height - BorderForBoxPlot + 3, x, 25);
+                                    g.DrawLine(penBoxPlot, x, GraphicsHeight - BorderForBoxPlot + 3, x, 25);
                                 }
                                 else
                                 {
-                                    g.DrawLine(penBoxPlot, x, Height - BorderForBoxPlot + 3, x, Height - BorderForBoxPlot);
+                                    g.DrawLine(penBoxPlot, x, GraphicsHeight - BorderForBoxPlot + 3, x, GraphicsHeight - BorderForBoxPlot);
                                 }
                             }
                         }
@@ -2680,7 +2682,7 @@ namespace Chart
               if (_chartView == enumChartView.BarGraph)
               {
                   // Bar names are drawn rotated instead of flat.
-                  DrawString(g, 0, Height, 270, Brushes.Black);
+                  DrawString(g, 0, GraphicsHeight, 270, Brushes.Black);
               }
               for (int i = 0; i < Small_markingX.Count; i++)
               {
@@ -2692,7 +2694,7 @@ namespace Chart
 
         private void DrawString(Graphics g, int x, int y, int angle, Brush brush)
         {
-            // Moves the origin to (0, Height) and rotates 270 degrees, so the labels read bottom
+            // Moves the origin to (x, y) and rotates 270 degrees, so the labels read bottom
             // to top. The rotation and translation are undone in reverse order so later drawing is
             // not rotated.
             g.TranslateTransform(x, y);
@@ -3028,8 +3030,8 @@ namespace Chart
             {
                 iterator++;
                 _smallMarking = new SmallMarking();
-                _smallMarking.SmallMarkingBegin = Height - BorderForBoxPlot + 3;
-                _smallMarking.SmallMarkingEnd = Height - BorderForBoxPlot+6;
+                _smallMarking.SmallMarkingBegin = GraphicsHeight - BorderForBoxPlot + 3;
+                _smallMarking.SmallMarkingEnd = GraphicsHeight - BorderForBoxPlot+6;
                 _smallMarking.smallMarking = xSmallPoint;
                 Small_markingX.Add(_smallMarking);
                 xSmallPoint += 8;

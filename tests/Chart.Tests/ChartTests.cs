@@ -154,6 +154,18 @@ namespace ChartTests
         }
 
         [Fact]
+        public void AnArrayOfSeriesWithDataTakesTheLogScale()
+        {
+            var c = WithSeries(1, 2);
+            var b = new CSeries { Name = "b", Cl = Color.Magenta };
+            b.SeriesData.AddRange(new[] { 1, 10, 100 }.Select((y, i) => new Chart.Point { X = i, Y = y }));
+            c.CreateSeries(new[] { b });
+            c.AxisYScale = false;
+            Assert.NotEmpty(Pixels(Shot(c), Color.Magenta));
+            Assert.Equal(new[] { "1", "10", "100" }, c.LabelsY.Select(l => l.Text));
+        }
+
+        [Fact]
         public void HiddenSeriesAreNotDrawn()
         {
             var c = WithSeries(1, 5, 2);
@@ -267,6 +279,19 @@ namespace ChartTests
             double AxisY(double v) => l0.Marking + (v - double.Parse(l0.Text)) * (l1.Marking - l0.Marking) / (double.Parse(l1.Text) - double.Parse(l0.Text));
             Assert.InRange(red.Where(q => q.X < columns[0] + 5).Min(q => q.Y), AxisY(20) - 2, AxisY(20) + 2);
             Assert.InRange(red.Where(q => q.X > columns.Last() - 5).Min(q => q.Y), AxisY(10) - 2, AxisY(10) + 2);
+        }
+
+        [Fact]
+        public void BarViewExportsAtItsOwnHeight()
+        {
+            var c = WithSeries(1, 5, 20);
+            c.ChartView = enumChartView.BarGraph;
+            c.DrawToBitmap(W, 300, out Bitmap bmp);
+            var red = Pixels(bmp, Color.Red, new Rectangle(0, 0, 455, 300));
+            Assert.InRange(red.Max(q => q.Y), 300 - 55, 300 - 55 + 4); // from the axis of the image, not of the control
+            TextMarking l0 = c.LabelsY[0], l1 = c.LabelsY[1];
+            double top = l0.Marking + (20 - double.Parse(l0.Text)) * (l1.Marking - l0.Marking) / (double.Parse(l1.Text) - double.Parse(l0.Text));
+            Assert.InRange(red.Min(q => q.Y), top - 2, top + 2);
         }
 
         [Fact]
