@@ -146,8 +146,7 @@ namespace Chart
                     _DTE ide = rotEnumerator.Value as _DTE;
                     if (ide != null)
                     {
-                        // When openSolutionsOnly is false, nothing is added, so that call always
-                        // returns an empty list.
+                        // When openSolutionsOnly is false, every IDE is added.
                         if (openSolutionsOnly)
                         {
                             // Reading Solution can throw if that IDE is busy or shutting down;
@@ -164,6 +163,8 @@ namespace Chart
                             // Если исключить не возможно, то пусть будет.
                             catch { }
                         }
+                        else
+                            ides.Add(ide);
                     }
                 }
             }
@@ -186,6 +187,9 @@ namespace Chart
                 for (int p = 1; p <= sol.Projects.Count; ++p)
                 {
                     Project pr = sol.Projects.Item(p);
+                    // A solution folder or an unloaded project has no path and is skipped.
+                    if (pr.FullName == string.Empty)
+                        continue;
                     string dirPath = Path.GetDirectoryName(pr.FullName);
                     // The file is looked for one folder above each project's folder. For example,
                     // C:\Sln\Proj\Proj.csproj gives C:\Sln\Proj\..\ChartHelp.chm.

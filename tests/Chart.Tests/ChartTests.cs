@@ -3,6 +3,9 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Linq;
+using System.Reflection;
+using System.Runtime.Remoting.Messaging;
+using System.Runtime.Remoting.Proxies;
 using System.Windows.Forms;
 using Chart;
 using Xunit;
@@ -34,6 +37,19 @@ namespace ChartTests
     {
         public List<TextMarking> LabelsX => TextMarkingX;
         public double PixelX(double v) => PixelRectWidth1 + (v - MinX) * XCoef;
+    }
+
+    // An IDE object whose every member answers as the function says (by member name).
+    class Stand<T> : RealProxy
+    {
+        readonly Func<string, object> _answer;
+        Stand(Func<string, object> answer) : base(typeof(T)) { _answer = answer; }
+        public static T Of(Func<string, object> answer) => (T)new Stand<T>(answer).GetTransparentProxy();
+        public override IMessage Invoke(IMessage msg)
+        {
+            var call = (IMethodCallMessage)msg;
+            return new ReturnMessage(_answer(call.MethodName), null, 0, call.LogicalCallContext, call);
+        }
     }
 
     public class ChartTests
@@ -314,6 +330,17 @@ namespace ChartTests
             c.Mouse(MouseButtons.Right, x, 200, down: true);
             c.Mouse(MouseButtons.Right, x + dx, 200, up: true);
             Assert.Equal((10, 50), (c.Zoom.Item1, c.Zoom.Item2));
+        }
+
+        [Fact]
+        public void HelpSkipsAProjectWithNoPath()
+        {
+            var unloaded = Stand<EnvDTE.Project>.Of(m => ""); // a solution folder or an unloaded project
+            var projects = Stand<EnvDTE.Projects>.Of(m => m == "get_Count" ? 1 : (object)unloaded);
+            var solution = Stand<EnvDTE.Solution>.Of(m => projects);
+            var ide = Stand<EnvDTE._DTE>.Of(m => solution);
+            var find = typeof(ChartDesigner).GetMethod("FindHelpFile", BindingFlags.NonPublic | BindingFlags.Instance);
+            Assert.Null(find.Invoke(new ChartDesigner(), new object[] { new List<EnvDTE._DTE> { ide }, "ChartHelp.chm" }));
         }
 
         static FlagProbe WithFlags(out CFlagSeries flags)
