@@ -427,7 +427,7 @@ namespace Chart
             };
             for (int i = 0; i < Series.Count; i++)
             {
-              var myPen = new Pen(Series[i].Cl, 0);
+              using var myPen = new Pen(Series[i].Cl, 0);
               // Row i of the legend line is centred at (i+1)*(h+3) - h/2 less the scroll. With h
               // 14, row 0 sits at y 10.
               PointF[] curvePoints2 = { new PointF(CheckBox[i].Size.Width + 15 - Panel.HorizontalScroll.Value, (i + 1) * (CheckBox[i].Size.Height + 3) - CheckBox[i].Size.Height / 2 - Panel.VerticalScroll.Value),
@@ -563,6 +563,8 @@ namespace Chart
         /// <param name="n">Номер элемента</param>
         private void DelCheckBox(int n)
         {
+            CheckBox[n].Dispose();
+            _label[n].Dispose();
             CheckBox.RemoveAt(n);
             _label.RemoveAt(n);
             Panel.Controls.Clear();
@@ -633,6 +635,8 @@ namespace Chart
             int countOfSeries = cSeries.Length;
             Series.Clear();
             _logPoint.Clear();
+            CheckBox.ForEach(c => c.Dispose());
+            _label.ForEach(l => l.Dispose());
             CheckBox.Clear();
             _label.Clear();
             Panel.Controls.Clear();
@@ -712,6 +716,8 @@ namespace Chart
         {
             Series.Clear();
             _logPoint.Clear();
+            CheckBox.ForEach(c => c.Dispose());
+            _label.ForEach(l => l.Dispose());
             CheckBox.Clear();
             _label.Clear();
             Panel.Controls.Clear();
@@ -2120,9 +2126,9 @@ namespace Chart
         /// <param name="g">графическая область работы</param>
         private void  FindFontSizes(int spForSmallBorder, Graphics g)
         {
-          var myFont = new Font("Arial", FontSize);
+          using var myFont = new Font("Arial", FontSize);
           // ReSharper disable once UnusedVariable
-          var myFontSize = new Font("Arial", 10);
+          using var myFontSize = new Font("Arial", 10);
           // Resets the left border on every paint before MarkingYScale widens it.
           PixelRectWidth1 = spForSmallBorder;
           PixelRectWidth2 = Panel.Location.X - Consts;
@@ -2448,12 +2454,12 @@ namespace Chart
         /// <param name="g">графическая область вывода</param>
         private void MakeAllDrawings(Graphics g)
         {
-            var axisPen = new Pen(Color.Black, 2); //Перо для теней
-            var myBorderPen = new Pen(Color.Gray, 2); //Перо для рамки графика
-            var myFont = new Font("Arial", 7);
-            var myFontSize= new Font("Arial", 10);
-            var myBrushName = new SolidBrush(Color.Black); //Кисть для подписей
-            var myBrushHeader = new SolidBrush(Color.Blue); //Кисть для главного текста
+            using var axisPen = new Pen(Color.Black, 2); //Перо для теней
+            using var myBorderPen = new Pen(Color.Gray, 2); //Перо для рамки графика
+            using var myFont = new Font("Arial", 7);
+            using var myFontSize= new Font("Arial", 10);
+            using var myBrushName = new SolidBrush(Color.Black); //Кисть для подписей
+            using var myBrushHeader = new SolidBrush(Color.Blue); //Кисть для главного текста
             int width = GraphicsWidth - Panel.Size.Width - DeltaX;
             int height = GraphicsHeight;
             CalcPercentInPixel(width, Rect);
@@ -2518,8 +2524,8 @@ namespace Chart
                     if(_rBLog.Checked)
                       _masPoint = new System.Drawing.Point[_logPoint[i].Log.Count];
 
-                        var pen = new Pen(Series[i].Cl, 1);
-                        var penBoxPlot = new Pen(Color.Red, _boxPlotWidth);
+                        using var pen = new Pen(Series[i].Cl, 1);
+                        using var penBoxPlot = new Pen(Color.Red, _boxPlotWidth);
 
                         for (int jt = 0; jt < Series[i].SeriesData.Count; jt++)
                         {
@@ -2588,9 +2594,9 @@ namespace Chart
         /// <param name="g">графическая область вывода</param>
         protected void DrawDatumLine(Graphics g)
         {
-            Pen penLine = new Pen(Color.Gray, 1);
+            using Pen penLine = new Pen(Color.Gray, 1);
             penLine.DashStyle = DashStyle.Dash;
-            var myFont = new Font("Arial", FontSize);
+            using var myFont = new Font("Arial", FontSize);
             int width = GraphicsWidth;
             int height = GraphicsHeight;
             Size size = Panel.Size;
@@ -2598,7 +2604,7 @@ namespace Chart
             height = GraphicsHeight;
             int widths = CalcPercentInPixel(width, Rect); //Процент от ширины
             int heights = CalcPercentInPixel(height, Rect); //Процент от высоты
-            var myBrush = new SolidBrush(Color.Gray);
+            using var myBrush = new SolidBrush(Color.Gray);
             var curvePoints = new[] {new PointF(PixelRectWidth1 - 5, heights), new PointF((PixelRectWidth1 + HLength), heights)};
             g.DrawLines(penLine, curvePoints);
             g.DrawString("0", myFont, myBrush, PixelRectWidth1 - 15, heights - 5);
@@ -2613,13 +2619,13 @@ namespace Chart
         /// <param name="g">графическая область вывода</param>
         protected void DrawMarkingY(Graphics g)
         {
-            var pen = new Pen(Color.Gray, 0);
-            var penLine = new Pen(Color.Gray, 1);
-            var brushName = new SolidBrush(Color.Black);
+            using var pen = new Pen(Color.Gray, 0);
+            using var penLine = new Pen(Color.Gray, 1);
+            using var brushName = new SolidBrush(Color.Black);
             penLine.DashStyle = DashStyle.Dash;
             pen.Width = 1f;
 
-            var myFont = new Font("Arial", FontSize);
+            using var myFont = new Font("Arial", FontSize);
             int width = GraphicsWidth;
             int height = GraphicsHeight;
             Size size = Panel.Size;
@@ -2648,12 +2654,12 @@ namespace Chart
         /// <param name="g">Графическая фодлкасть вывода</param>
         protected void DrawMarkingX(Graphics g)
         {
-          var pen = new Pen(Color.Gray, 0);
-          var penLine = new Pen(Color.Gray, 1);
-          var brushName = new SolidBrush(Color.Black);
+          using var pen = new Pen(Color.Gray, 0);
+          using var penLine = new Pen(Color.Gray, 1);
+          using var brushName = new SolidBrush(Color.Black);
           penLine.DashStyle= DashStyle.Dash;
           pen.Width = 1f;
-          var myFont = new Font("Arial", FontSize);
+          using var myFont = new Font("Arial", FontSize);
           int width = GraphicsWidth;
           int height = GraphicsHeight;
           var size = Panel.Size;
@@ -2661,7 +2667,7 @@ namespace Chart
           height = GraphicsHeight;
           CalcPercentInPixel(width, Rect); 
           CalcPercentInPixel(height, Rect);
-          var format = new StringFormat();
+          using var format = new StringFormat();
               for (int i = 0; i < TextMarkingX.Count; i++)
               {
                   var markings = new[]{new PointF(TextMarkingX[i].Marking, TextMarkingX[i].MarkingBegin - 5),
@@ -2704,7 +2710,8 @@ namespace Chart
                 if (TextMarkingX.Count != 0)
                 {
                     var txt = TextMarkingX[i].Text;
-                    g.DrawString(txt, new Font(Font.FontFamily, 10),brush, new RectangleF(0, TextMarkingX[i].Marking-10, 50, 17));
+                    using var font = new Font(Font.FontFamily, 10);
+                    g.DrawString(txt, font,brush, new RectangleF(0, TextMarkingX[i].Marking-10, 50, 17));
                } 
             }
             g.RotateTransform(-angle);
@@ -2882,7 +2889,7 @@ namespace Chart
             // Export images are at least 200 by 200 px.
             RestrictExportSize(ref width, ref height);//Запрещаем слишком маленний размер области рисования
             bmp = new Bitmap(width, height);//Инициализируем bmp-объект
-            Graphics graphics = Graphics.FromImage(bmp);//Получаем графическую область из bmp-объекта
+            using Graphics graphics = Graphics.FromImage(bmp);//Получаем графическую область из bmp-объекта
             DrawAllControls(graphics, width, height);//Рисуем все необходимые компоненты
         }
 
@@ -3051,7 +3058,7 @@ namespace Chart
                 if (Series[i].SeriesData.Count > 0)
                     FForZoomToo = true;
             }
-            var myPen = new Pen(Color.Blue, 1) {DashStyle = DashStyle.Custom};
+            using var myPen = new Pen(Color.Blue, 1) {DashStyle = DashStyle.Custom};
             myPen.DashPattern = new float[] { 3, 3 };
             // The dashed zoom rectangle is drawn under the chart from the previous mouse move. An
             // empty rectangle draws nothing.

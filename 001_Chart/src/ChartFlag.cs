@@ -317,8 +317,8 @@ namespace Chart
             FindDrawingFlags();
             base.DrawToBitmap(width, height, out bmp);
 
-            // The Graphics created here is not disposed; the bitmap is owned by the caller.
-            Graphics g = Graphics.FromImage(bmp);
+            // The Graphics made here is disposed after drawing; the bitmap is owned by the caller.
+            using Graphics g = Graphics.FromImage(bmp);
             this.DrawFlags(g);
         }
 
@@ -551,7 +551,7 @@ namespace Chart
             }
             //Объявляем переменную для карандаша, которым будем рисовать
             //область отрисовки одомандов.
-            Pen pen = new Pen(Color.Black, 2);
+            using Pen pen = new Pen(Color.Black, 2);
             // The number of unchecked checkboxes is counted here, but the result is never used
             // below.
             int count = 0;
@@ -615,7 +615,7 @@ namespace Chart
                 this.masPoint =
                     new System.Drawing.Point[Flag_Series[i].SeriesData.Count];
                 //Указываем цвет и ширину карандаша
-                Pen pen1 = new Pen(Flag_Series[i].cl, Flag_Thickness);
+                using Pen pen1 = new Pen(Flag_Series[i].cl, Flag_Thickness);
                 //Внутренний цикл, вычисляющий координаты.
                 for (int j = 0; j < Flag_Series[i].SeriesData.Count; j++)
                 {
