@@ -2469,7 +2469,7 @@ namespace Chart
             // frame a few pixels down.
             if (_fixedMinMax || _fForZoom)
                 FlagDraw = true;
-            if (!_fixedMinMax) FlagDraw = false;
+            else FlagDraw = false;
             if(ChartView == enumChartView.BarGraph)
             {
              if (Flag && Fg)
