@@ -820,6 +820,10 @@ CmdWrBlock_Click_Error:
 					StatusBar.Items(0).Text = "Comm Checksum Error"
 					StatusBar.Refresh()
 					EnterBootloader = 1
+				Else
+					StatusBar.Items(0).Text = "Error Enter Bootloader"
+					StatusBar.Refresh()
+					EnterBootloader = 1
 				End If
 			Else
 				EnterBootloader = 1

@@ -171,11 +171,10 @@ Public Class BootLoaderTests
 	End Sub
 
 	''' <summary>
-	''' With a bridge that takes every write but fails every read (status FF), Auto stops at the enter
-	''' record's status and Write Block doesn't go on to exit.
+	''' Runs, in place of the bridge stand-in, a bridge that takes every write and answers every read with Reply
+	''' (FF: the read failed), loads a boot file of blocks 0 to 2 and opens COM1.
 	''' </summary>
-	<Fact>
-	Public Sub AutoStopsWhenTheStatusCannotBeRead()
+	Private Sub ConnectFake(ParamArray Reply() As Byte)
 		Dim Device = Pty()
 		Dim Bridge As New Thread(
 			Sub()
@@ -189,8 +188,10 @@ Public Class BootLoaderTests
 							For i = 1 To Length
 								Port.ReadByte()
 							Next
-							Dim Reply As Byte = If(Command = &H83, 0, &HFF)
-							Answers.Write({&HFF, 1, 2, Command, Reply, CByte((3 + Command + Reply) And &HFF)}, 0, 6)
+							Dim Data = If(Command = &H83, {CByte(0)}, Reply)
+							Dim Frame = {CByte(&HFF), CByte(1), CByte(Data.Length + 1), Command}.Concat(Data).ToList()
+							Frame.Add(CByte(Frame.Skip(1).Sum(Function(b) CInt(b)) And &HFF))
+							Answers.Write(Frame.ToArray(), 0, Frame.Count)
 							Answers.Flush()
 						End While
 					End Using
@@ -200,6 +201,15 @@ Public Class BootLoaderTests
 		Bridge.Start()
 		Form.OpenBootFile(BootFile(0, 1, 2))
 		Form.CmdSerialPort.PerformClick()
+	End Sub
+
+	''' <summary>
+	''' With a bridge that takes every write but fails every read (status FF), Auto stops at the enter
+	''' record's status and Write Block doesn't go on to exit.
+	''' </summary>
+	<Fact>
+	Public Sub AutoStopsWhenTheStatusCannotBeRead()
+		ConnectFake(&HFF)
 		Form.CmdAuto.PerformClick()
 		Assert.Equal("Read Error", Status)
 		Assert.DoesNotContain("Attempting to Write Block", Form.TextBox1.Text)
@@ -207,6 +217,15 @@ Public Class BootLoaderTests
 		Form.CmdWriteBlock.PerformClick()
 		Assert.Contains("Attempting to Write Block", Form.TextBox1.Text)
 		Assert.DoesNotContain("Exit Bootloader", Form.TextBox1.Text)
+	End Sub
+
+	''' <summary>A target whose status after the enter record holds neither the bootload bit nor an error bit.</summary>
+	<Fact>
+	Public Sub AutoStopsWhenTheTargetDoesNotEnterBootloadMode()
+		ConnectFake(&H38, 1, 0)
+		Form.CmdAuto.PerformClick()
+		Assert.Equal("Error Enter Bootloader", Status)
+		Assert.DoesNotContain("Attempting to Write Block", Form.TextBox1.Text)
 	End Sub
 
 	<Fact>
