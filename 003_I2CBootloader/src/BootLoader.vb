@@ -101,6 +101,7 @@ Friend Class BootLoader
 CmdAuto_Click_Exit:
 		Exit Sub
 CmdAuto_Click_Error:
+		StatusBar.Items(0).Text = Err.Description
 		Resume CmdAuto_Click_Exit
 
 	End Sub
@@ -126,6 +127,7 @@ CmdAuto_Click_Error:
 CmdEnterBL_Click_Exit:
 		Exit Sub
 CmdEnterBL_Click_Error:
+		StatusBar.Items(0).Text = Err.Description
 		Resume CmdEnterBL_Click_Exit
 
 	End Sub
@@ -151,6 +153,7 @@ CmdEnterBL_Click_Error:
 CmdExit_Click_Exit:
 		Exit Sub
 CmdExit_Click_Error:
+		StatusBar.Items(0).Text = Err.Description
 		Resume CmdExit_Click_Exit
 
 	End Sub
@@ -193,6 +196,7 @@ CmdExit_Click_Error:
 CmdWrChecksum_Click_Exit:
 		Exit Sub
 CmdWrChecksum_Click_Error:
+		StatusBar.Items(0).Text = Err.Description
 		Resume CmdWrChecksum_Click_Exit
 
 	End Sub
@@ -258,6 +262,7 @@ CmdWrChecksum_Click_Error:
 CmdWrBlock_Click_Exit:
 		Exit Sub
 CmdWrBlock_Click_Error:
+		StatusBar.Items(0).Text = Err.Description
 		Resume CmdWrBlock_Click_Exit
 
 	End Sub
@@ -490,6 +495,7 @@ CmdWrBlock_Click_Error:
 					If InputValue = &HFF Then
 						InputText = ""
 						InputText = InputText & Hex(InputValue) & "-"
+						Checksum = 0
 						StateMachine = 1
 					End If
 				Case 1
@@ -626,6 +632,10 @@ CmdWrBlock_Click_Error:
 					DestData(i) = RxBuffer(i + 2)
 				Next i
 				ReadFromSlave = 0
+			Else
+				ReadFromSlave = 1
+				StatusBar.Items(0).Text = "Read Error"
+				StatusBar.Refresh()
 			End If
 		End If
 
