@@ -1175,6 +1175,7 @@ namespace JTAG_BUS_CONTROL
                     iRectRadius = 1;
                 }
 
+                gp[i]?.Dispose();
                 gp[i] = Create(x, iRectStartPos - (iRectHeight / 2), iRectWidth, iRectHeight, iRectRadius);
                 e.Graphics.FillPath(System.Drawing.Brushes.AliceBlue, gp[i]);
                 e.Graphics.DrawPath(rect, gp[i]);
@@ -1186,7 +1187,9 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 //name
+                font.Dispose();
                 font = new Font("Courier New", iTextRectSize, FontStyle.Bold);
+                drawBrush.Dispose();
                 drawBrush = new SolidBrush(System.Drawing.Color.Gray);
                 drawBrush2 = new SolidBrush(System.Drawing.Color.Black);
                 drawBrush3 = new SolidBrush(System.Drawing.Color.Green);
@@ -1203,6 +1206,7 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 TextString = "(" + i.ToString() + ")";
+                fontDevice.Dispose();
                 fontDevice = new Font("Arial", iTextDeviceNumbSize);
 
                 float_x = x + iTextDeviceNumbX;
@@ -1217,6 +1221,7 @@ namespace JTAG_BUS_CONTROL
 
                 //IR#
                 TextString = "IR#:";
+                font.Dispose();
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold);
 
                 // Measure string.
@@ -1228,6 +1233,7 @@ namespace JTAG_BUS_CONTROL
                 e.Graphics.DrawString(TextString, font, drawBrush3, float_x, float_y, strFormat);
 
                 TextString = FormatNumber(DS[i].IR);
+                font.Dispose();
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold | FontStyle.Underline);
 
                 e.Graphics.DrawString(TextString, font, drawBrush3,
@@ -1242,6 +1248,7 @@ namespace JTAG_BUS_CONTROL
 
                 //DR#:
                 TextString = "DR#: ";
+                font.Dispose();
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold);
 
                 int tempLength1 = (int)e.Graphics.MeasureString(TextString, font).Width;
@@ -1253,6 +1260,7 @@ namespace JTAG_BUS_CONTROL
                 e.Graphics.DrawString(TextString, font, drawBrush3, float_x, float_y, strFormat);
 
                 TextString = FormatNumber(DS[i].DR);
+                font.Dispose();
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold | FontStyle.Underline);
 
                 e.Graphics.DrawString(TextString, font, drawBrush3,
@@ -1269,6 +1277,7 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 TextString = "TMS";
+                font.Dispose();
                 font = new Font("Arial", iTextRectTMSSize, FontStyle.Bold);
 
                 float_x = x + iTextRectTMSX;
@@ -1282,6 +1291,7 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 TextString = "TCK";
+                font.Dispose();
                 font = new Font("Arial", iTextRectTCKSize, FontStyle.Bold);
 
                 float_x = x + iTextRectTCKX;
@@ -1296,6 +1306,7 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 TextString = "TDI";
+                font.Dispose();
                 font = new Font("Arial", iTextRectTDISize, FontStyle.Bold);
 
                 float_x = x + iTextRectTDIX;
@@ -1309,6 +1320,7 @@ namespace JTAG_BUS_CONTROL
                 }
 
                 TextString = "TDO";
+                font.Dispose();
                 font = new Font("Arial", iTextRectTDOSize, FontStyle.Bold);
 
                 float_x = x + iTextRectTDOX;
@@ -1368,6 +1380,8 @@ namespace JTAG_BUS_CONTROL
 
                 e.Graphics.DrawLines(rect, pfsLineTDO3);
                 //--------
+                drawBrush2.Dispose();
+                drawBrush3.Dispose();
 
                 x = x + iRectWidth + iRectIndent;
             }
@@ -1404,12 +1418,17 @@ namespace JTAG_BUS_CONTROL
 
                 e.Graphics.DrawPath(penSel0, gp[i1]);
                 e.Graphics.FillPath(blueBrush, gp[i1]);
+                penSel0.Dispose();
+                blueBrush.Dispose();
 
                 isSelcted = true;
             }
 
             // Dispose of objects
             drawBrush.Dispose();
+            font.Dispose();
+            fontDevice.Dispose();
+            strFormat.Dispose();
             rect.Dispose();
 
             // A disabled control is covered with a translucent gray hatch over its whole area.
@@ -1420,8 +1439,10 @@ namespace JTAG_BUS_CONTROL
                 HatchBrush blueBrush = new HatchBrush(System.Drawing.Drawing2D.HatchStyle.Percent70, gray, Color.Transparent);
                 System.Drawing.Drawing2D.GraphicsPath gp1 = new System.Drawing.Drawing2D.GraphicsPath();
 
+                gp1.Dispose();
                 gp1 = Create(0, 0, Width, Height, 1);
                 e.Graphics.FillPath(blueBrush, gp1);
+                gp1.Dispose();
 
                 blueBrush.Dispose();
             }

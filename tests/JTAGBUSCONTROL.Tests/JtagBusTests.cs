@@ -205,5 +205,29 @@ namespace JTAGBUSCONTROL.Tests
             Color disabled = At(Box(1));
             Assert.True(disabled.R < Color.AliceBlue.R - 40, disabled.ToString());
         }
+
+        // Each paint's fonts, brushes and paths are freed: a thousand paints of eight devices leave the
+        // process's memory where it was.
+        [Fact]
+        public void RepaintingFreesItsFontsAndBrushes()
+        {
+            var bus = new JTAG_BUS { Height = 120, DeviceCount = 8 };
+            using (var bmp = new Bitmap(bus.Width, bus.Height))
+            {
+                long Paint(int times)
+                {
+                    for (int k = 0; k < times; k++)
+                    {
+                        bus.DrawToBitmap(bmp, new Rectangle(0, 0, bmp.Width, bmp.Height));
+                    }
+                    GC.Collect();
+                    GC.WaitForPendingFinalizers();
+                    return System.Diagnostics.Process.GetCurrentProcess().PrivateMemorySize64 >> 20;
+                }
+                long first = Paint(100);
+                long last = Paint(1000);
+                Assert.True(last - first < 8, first + " MB, then " + last + " MB");
+            }
+        }
     }
 }
