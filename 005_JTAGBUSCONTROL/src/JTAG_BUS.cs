@@ -258,6 +258,9 @@ namespace JTAG_BUS_CONTROL
             textWidthJTAG = Convert.ToInt32(gr.MeasureString(msg, font).Width);
             // About 1/30 is added to the measured width as a margin. For example, 300 becomes 310.
             textWidthJTAG = textWidthJTAG + (textWidthJTAG / 30);
+            square.Dispose();
+            font.Dispose();
+            gr.Dispose();
 
             int desiredWidth = CalcWidth(QuantityDev);
 
@@ -690,6 +693,12 @@ namespace JTAG_BUS_CONTROL
             FormDeviceSettings.Text = "Device Properties";
 
             FormDeviceSettings.ShowDialog();
+            errorProvider.Dispose();
+            FormDeviceSettings.Dispose();
+            labelDevice.Font.Dispose();
+            labelName.Font.Dispose();
+            labelIR.Font.Dispose();
+            labelDR.Font.Dispose();
         }
 
         /// <summary>

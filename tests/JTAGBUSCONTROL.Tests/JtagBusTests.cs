@@ -172,6 +172,7 @@ namespace JTAGBUSCONTROL.Tests
         }
 
         [Theory]
+        [InlineData("0", "8")]
         [InlineData("200", "8")]
         [InlineData("8", "0")]
         [InlineData("", "8")]
