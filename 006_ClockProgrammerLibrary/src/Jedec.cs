@@ -51,9 +51,8 @@ namespace ClockProgrammerLibrary
         	    array = array.Remove(0, 1);
             }
             
-            // "X4" pads to at least four hex digits; a sum above 0xFFFF gives more digits and will
-            // not match the four characters read from the 'C' line.
-            code = sum.ToString("X4");
+            // The fuse checksum is the sum taken modulo 65536, four hex digits as on the 'C' line.
+            code = (sum & 0xFFFF).ToString("X4");
 
             return  code;        
         }

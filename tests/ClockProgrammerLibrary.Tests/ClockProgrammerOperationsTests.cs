@@ -110,6 +110,16 @@ namespace ClockProgrammerLibrary.Tests
         }
 
         [Fact]
+        public void Load_takes_a_jedec_file_whose_fuse_bytes_sum_past_16_bits()
+        {
+            byte[] data = Enumerable.Repeat((byte)0xFF, 300).ToArray();
+            string path = WriteJedec("CY5077", data);
+            Assert.Contains("\r\nC2AD4*\r\n", File.ReadAllText(path));
+            Assert.Equal(S_OK, Load(path));
+            Assert.Equal(Hex(data), ops.m_ActiveJedec.JedecData);
+        }
+
+        [Fact]
         public void Read_prints_the_chip_map_and_reports_a_non_blank_otp_part()
         {
             Data12.CopyTo(board.Chip, 0x40);
