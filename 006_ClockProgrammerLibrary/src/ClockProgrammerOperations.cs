@@ -300,17 +300,19 @@ namespace ClockProgrammerLibrary
         /// </summary>
         private void AppendTextToLog(string actions, string results, bool showTime)
         {
-            if (d != null)
+            SetLogDelegate handler = d;
+            if (handler != null)
             {
-                d(actions, results, showTime);
+                handler(actions, results, showTime);
             }
         }
 
         private void AppendRangeToLog(string[][] rows)
         {
-            if (e != null)
+            SetLogRangeDelegate handler = e;
+            if (handler != null)
             {
-                e(rows);
+                handler(rows);
             }
         }
         #endregion
@@ -620,10 +622,10 @@ namespace ClockProgrammerLibrary
                 Jedec.AssembleJedecInHash(data, ref wholeJedec, hash);
 
                 // start saving
-                TextWriter tWriter = new StreamWriter(m_sSaveJedFile);
-
-                tWriter.Write(wholeJedec);
-                tWriter.Close();
+                using (TextWriter tWriter = new StreamWriter(m_sSaveJedFile))
+                {
+                    tWriter.Write(wholeJedec);
+                }
 
                 AppendTextToLog("JEDEC file is saved", m_sSaveJedFile, true);
 
