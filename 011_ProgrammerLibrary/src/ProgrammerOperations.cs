@@ -556,8 +556,8 @@ namespace ProgrammerLibrary
 
         /// <summary>
         /// Only family codes 0x00 and 0x04 are checked against capability bits in byte 3 (bits 0x01
-        /// and 0x02). Other codes pass. SetChipType runs even after a failed check, and its return
-        /// value replaces result, so a capability failure leaves only the message in m_sLastError.
+        /// and 0x02). Other codes pass. A failed check returns E_FAIL with its message in
+        /// m_sLastError, before SetChipType.
         /// </summary>
         private int CheckProgrammerCompatibility()
         {
@@ -592,6 +592,7 @@ namespace ProgrammerLibrary
             {
                 string sFmt = "Selected device " + m_ActiveDevice.deviceName + " is not supported by this programmer";
                 m_sLastError = sFmt;
+                return result;
             }
 
             // Set Chip type

@@ -324,6 +324,17 @@ public class ProgrammerOperationsTests : IDisposable
     }
 
     [Fact]
+    public void ProgrammerWithoutTheFamilysCapabilityRefusesTheDevice()
+    {
+        Setup(Jtag);
+        pp.Capabilities[3] = 0x01;      // first-generation chips only
+        WriteImage(Pattern(pp.Socket.Flash.Length, 1));
+        Assert.Equal(-1, ops.Program());
+        Assert.Equal("FAILED! Selected device B3-16K is not supported by this programmer", log.Last());
+        Assert.All(pp.Socket.Flash, b => Assert.Equal(0, b));
+    }
+
+    [Fact]
     public void EraseBlockOutOfRangeFails()
     {
         Setup(Swd);
