@@ -241,6 +241,23 @@ public class ProgrammerOperationsTests : IDisposable
         Assert.Equal(flash, pp.Socket.Flash);
     }
 
+    [Fact]
+    public void PatchRewritesADistinctRowOfTheSecondArray()
+    {
+        Setup(Jtag);
+        DeviceEntry b3 = pp.Socket.Device;      // the same chip as two arrays of 32 rows
+        pp.Socket.Device = new DeviceEntry { Name = b3.Name, Family = b3.Family, FamilyCode = b3.FamilyCode, Pins = b3.Pins,
+            FlashSize = b3.FlashSize, SiliconIDs = b3.SiliconIDs, RowSize = b3.RowSize, Banks = 2, RowsPerBank = 32 };
+        byte[] flash = Pattern(pp.Socket.Flash.Length, 1);
+        WriteImage(flash);
+        flash.CopyTo(pp.Socket.Flash, 0);
+        Pattern(flash.Length / 8, 3).CopyTo(pp.Socket.Config, 0);
+        pp.Socket.Flash[b3.RowSize * (32 + 4)] ^= 0x55;
+        Assert.Equal(0, ops.Patch());
+        Assert.Contains(" Distinct  Blocks:    1", log);
+        Assert.Equal(flash, pp.Socket.Flash);
+    }
+
     [Theory]
     [InlineData(Swd, "A1", 8192)]
     [InlineData(Jtag, "B3", 16384)]
