@@ -1100,6 +1100,18 @@ namespace ProgrammerLibrary
                 flashSize = 0;
                 result = E_FAIL;
             }
+            finally
+            {
+                try
+                {
+                    String msgError;
+                    if (m_eProtocol == enumInterfaces.IF_SWD)
+                        pp.ReleaseChip(out msgError);
+                    else
+                        pp.PSoC3_ReleaseChip(out msgError);
+                }
+                catch {}
+            }
             return result;
         }
         //////////////////// GET DETECTED SILICON ID ////////
@@ -1146,6 +1158,18 @@ namespace ProgrammerLibrary
                 siliconID = null;
                 RevisionID = 0;
                 result = E_FAIL;
+            }
+            finally
+            {
+                try
+                {
+                    String msgError;
+                    if (m_eProtocol == enumInterfaces.IF_SWD)
+                        pp.ReleaseChip(out msgError);
+                    else
+                        pp.PSoC3_ReleaseChip(out msgError);
+                }
+                catch {}
             }
             return result;
         }
