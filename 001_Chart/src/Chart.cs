@@ -533,7 +533,7 @@ namespace Chart
             CheckBox.Add(checkBox);
             _label.Add(label);
             checkBox.CheckedChanged += CheckBoxCheckedChange;
-            Series[CheckBox.Count - 1].Name = Convert.ToString(text);
+            Series[CheckBox.Count - 1].Name = text;
             Series[CheckBox.Count - 1].Cl = col;
             checkBox.Name = @"checkBox";
             checkBox.AutoSize = false;
@@ -1683,7 +1683,7 @@ namespace Chart
                 big.Value = 0;
                 big.CountBetween = VLength / 2 + 25;
             }
-            FillTextMarkingY(big.Points, big.Coefic, (float)big.ValueFloat, big.CountBetween, heights, weight);
+            FillTextMarkingY(big.Points, big.Coefic, big.ValueFloat, big.CountBetween, heights, weight);
             SmallMarkingY(weight, height, heights, big.CountBetween);
         }
 
@@ -2347,7 +2347,7 @@ namespace Chart
                         {
                             // 23 is the top edge of the frame drawn at the end of MakeAllDrawings.
                             // Values above a fixed MaxY are pinned there.
-                            _masPoint[jt].Y = Convert.ToInt32(23);
+                            _masPoint[jt].Y = 23;
                             _masPoint[jt].X =
                                 Convert.ToInt32(PixelRectWidth1 +
                                                 (Series[i].SeriesData[jt].X - MinX) * XCoef);
@@ -2355,7 +2355,7 @@ namespace Chart
                         if (Series[i].SeriesData[jt].Y < MinY)
                         {
                             // Values below a fixed MinY are pinned to the bottom line.
-                            _masPoint[jt].Y = Convert.ToInt32(GraphicsHeight -SpForSmallBorder );
+                            _masPoint[jt].Y = GraphicsHeight -SpForSmallBorder;
                             _masPoint[jt].X =
                                 Convert.ToInt32(PixelRectWidth1 +
                                                 (Series[i].SeriesData[jt].X - MinX) * XCoef);
@@ -2383,10 +2383,10 @@ namespace Chart
                         // When zoomed, points outside the Y window are pinned to the frame. The
                         // bottom pin sits 4 px lower, matching the taller frame drawn when
                         // FlagDraw is set.
-                        if (Series[i].SeriesData[jt].Y > MaxY) _masPoint[jt].Y = Convert.ToInt32(23);
+                        if (Series[i].SeriesData[jt].Y > MaxY) _masPoint[jt].Y = 23;
 
                         if (Series[i].SeriesData[jt].Y < MinY)
-                            _masPoint[jt].Y = Convert.ToInt32(GraphicsHeight -SpForSmallBorder+4 );
+                            _masPoint[jt].Y = GraphicsHeight -SpForSmallBorder+4;
                     }
                 }
                 else _masPoint[jt].Y = Convert.ToInt32(GraphicsHeight - SpForSmallBorder-VLength/2);
@@ -2429,9 +2429,9 @@ namespace Chart
             {
                 // Points outside the decade bounds are pinned to the top or bottom edge of the
                 // plot.
-                if (Series[i].SeriesData[jt].Y > _maxesY) _masPoint[jt].Y = Convert.ToInt32(SpForSmallBorder);
+                if (Series[i].SeriesData[jt].Y > _maxesY) _masPoint[jt].Y = SpForSmallBorder;
                 if (Series[i].SeriesData[jt].Y < _minesY)
-                    _masPoint[jt].Y = Convert.ToInt32(GraphicsHeight - SpForSmallBorder + _smallBorder);
+                    _masPoint[jt].Y = GraphicsHeight - SpForSmallBorder + _smallBorder;
             }
             //Вычисление координат точек для зуммированного графика по X
 

@@ -168,7 +168,7 @@ namespace Chart
             {
                 FlagPoint point;
                 point = new FlagPoint();
-                point.X = (int)x[i];
+                point.X = x[i];
                 point.Y = value;
                 Flag_Series[index].SeriesData.Add(point);
                 flags = true;
@@ -423,11 +423,11 @@ namespace Chart
                     {
                         if (Flag_Series[i].SeriesData[j].X < minFlagX)
                         {
-                            minFlagX = (int)Flag_Series[i].SeriesData[j].X;
+                            minFlagX = Flag_Series[i].SeriesData[j].X;
                         }
                         if (Flag_Series[i].SeriesData[j].X > maxFlagX)
                         {
-                            maxFlagX = (int)Flag_Series[i].SeriesData[j].X;
+                            maxFlagX = Flag_Series[i].SeriesData[j].X;
                         }
                     }
                 }                
