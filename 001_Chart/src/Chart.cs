@@ -600,8 +600,7 @@ namespace Chart
         /// <param name="version">как результат - версия графика</param>
         public void w_Version(out Version version)
         {
-            Assembly ast = Assembly.GetExecutingAssembly();
-            version = (ast.GetName().Version);
+            version = Assembly.GetExecutingAssembly().GetName().Version;
         }
         /// <summary>
         /// Функция создания(добавления) серий
@@ -687,9 +686,7 @@ namespace Chart
         /// <returns>возвращает статус ошибки. Если true, то процедура завершилась нормально, при ошибке false</returns>
         public bool RemoveSeries(string  name)
         {
-            string sname = name;
-            int i = FindIndex(sname);
-            return RemoveSeries(i);
+            return RemoveSeries(FindIndex(name));
         }
 
         /// <summary>
@@ -1126,8 +1123,7 @@ namespace Chart
         /// <param name="name">Имя очищаемой серии</param>
         public void ClearSerie(string name)
         {
-            int number = FindIndex(name);
-            ClearSerie(number);
+            ClearSerie(FindIndex(name));
             Invalidate();
         }
 
@@ -1793,8 +1789,7 @@ namespace Chart
         private static int CalcPercentInPixel(int width, int percent)
         {
             // Example: width 400 at 50% gives 200 px.
-            int pixels = Convert.ToInt32(Convert.ToDouble(width) * (Convert.ToDouble(percent) / 100));
-            return pixels;
+            return Convert.ToInt32(Convert.ToDouble(width) * (Convert.ToDouble(percent) / 100));
         }
 
         /// <summary>
@@ -2174,8 +2169,7 @@ namespace Chart
                   {
                     var f = Math.Round(Convert.ToDouble(TextMarkingY[j].Text), 3);
                     string str = f.ToString();
-                    var stringSize = g.MeasureString(str, myFont);
-                    int s = (int)stringSize.Width;
+                    int s = (int)g.MeasureString(str, myFont).Width;
                     if (s > _wFont) _wFont = s;
                   }
                 }
@@ -2185,8 +2179,7 @@ namespace Chart
                   maxY = max.ToString();
                   string minY = Math.Round(MinY, 3).ToString();
                   _wFont = (int)g.MeasureString(maxY, myFont).Width;
-                  var stringSize = g.MeasureString(minY, myFont);
-                  int s = (int)stringSize.Width;
+                  int s = (int)g.MeasureString(minY, myFont).Width;
                   if (s > _wFont) _wFont = s;
                 }
               }
@@ -2477,8 +2470,7 @@ namespace Chart
             else
                 FindHvLength(PixelRectWidth2, PixelRectWidth1, GraphicsHeight - SpForSmallBorder, SpForSmallBorder);
             }
-            string str = Inscription;
-            _inscSize = (int) g.MeasureString(str, myFont).Width;
+            _inscSize = (int) g.MeasureString(Inscription, myFont).Width;
             g.DrawString(Inscription, myFontSize, myBrushHeader, (PixelRectWidth1 + HLength / 2) - (_inscSize / 2), 3);
             if (ChartView == enumChartView.LinePlot)
               g.DrawString(AxisXUnits, myFontSize,myBrushName,PixelRectWidth2 + 5,GraphicsHeight - SpForSmallBorder -7); // Рисование единиц измерения
@@ -2637,8 +2629,7 @@ namespace Chart
             {
                 var markings = new[] {new PointF(PixelRectWidth1, TextMarkingY[i].Marking), new PointF(PixelRectWidth1 - 5, TextMarkingY[i].Marking)};
                 g.DrawLines(pen, markings);
-                string str = TextMarkingY[i].Text;
-                g.DrawString(str, myFont, brushName, 3, TextMarkingY[i].Marking - 5);
+                g.DrawString(TextMarkingY[i].Text, myFont, brushName, 3, TextMarkingY[i].Marking - 5);
                 var markings2 = new[] {new PointF(PixelRectWidth1, TextMarkingY[i].Marking), new PointF((PixelRectWidth1 + HLength), TextMarkingY[i].Marking)};
                 g.DrawLines(penLine, markings2);
             }

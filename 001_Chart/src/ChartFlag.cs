@@ -166,8 +166,7 @@ namespace Chart
             // Points are appended in the order given; they are not sorted by X.
             for (int i = 0; i < x.Length; i++)
             {
-                FlagPoint point;
-                point = new FlagPoint();
+                FlagPoint point = new FlagPoint();
                 point.X = x[i];
                 point.Y = value;
                 Flag_Series[index].SeriesData.Add(point);
@@ -449,10 +448,9 @@ namespace Chart
         double CalcPercentInPixel(double percent)
         {
             //Переводит проценты в пиксели.
-            double a = Convert.ToDouble(VLength) * Convert.ToDouble(percent) / 100;
             // Scales a percentage to pixels of plot height. For example, with VLength 200, 10
             // percent gives 20 pixels.
-            return a;
+            return Convert.ToDouble(VLength) * Convert.ToDouble(percent) / 100;
         }
 
         /// <summary>
