@@ -318,7 +318,7 @@ namespace Chart
             Panel.Location = new System.Drawing.Point(Width - PanelWidth - Consts, SpForPanels);
             Panel.BorderStyle = BorderStyle.FixedSingle;
             Panel.Name = "panel";
-            Panel.Size = new Size(130, 0);
+            Panel.Size = new Size(PanelWidth, 0);
             Panel.BackColor = Color.White;
             Panel.AutoScroll = true;
             Panel.Paint += PanelPaint1;
@@ -329,7 +329,7 @@ namespace Chart
             _shadowPanel.Visible = false;
             _shadowPanel.Location = new System.Drawing.Point(Width - PanelWidth - 7, 48);
             _shadowPanel.Name = "panel1";
-            _shadowPanel.Size = new Size(130, 0);
+            _shadowPanel.Size = new Size(PanelWidth, 0);
             _shadowPanel.BackColor = Color.Black;
           Controls.Add(_shadowPanel);
 
@@ -2449,7 +2449,7 @@ namespace Chart
         {
             using var axisPen = new Pen(Color.Black, 2); //Перо для теней
             using var myBorderPen = new Pen(Color.Gray, 2); //Перо для рамки графика
-            using var myFont = new Font("Arial", 7);
+            using var myFont = new Font("Arial", FontSize);
             using var myFontSize= new Font("Arial", 10);
             using var myBrushName = new SolidBrush(Color.Black); //Кисть для подписей
             using var myBrushHeader = new SolidBrush(Color.Blue); //Кисть для главного текста
@@ -2551,7 +2551,7 @@ namespace Chart
                                 }
                                 else if (_masPoint[_masPoint.Length - 1].Y < SpForSmallBorder)
                                 {
-                                    g.DrawLine(penBoxPlot, x, GraphicsHeight - BorderForBoxPlot + 3, x, 25);
+                                    g.DrawLine(penBoxPlot, x, GraphicsHeight - BorderForBoxPlot + 3, x, SpForSmallBorder);
                                 }
                                 else
                                 {
@@ -2600,7 +2600,7 @@ namespace Chart
             var curvePoints = new[] {new PointF(PixelRectWidth1 - 5, heights), new PointF((PixelRectWidth1 + HLength), heights)};
             g.DrawLines(penLine, curvePoints);
             g.DrawString("0", myFont, myBrush, PixelRectWidth1 - 15, heights - 5);
-            var curvePoints1 = new[] {new PointF(widths, 25), new PointF(widths, GraphicsHeight - SpForSmallBorder + 5)};
+            var curvePoints1 = new[] {new PointF(widths, SpForSmallBorder), new PointF(widths, GraphicsHeight - SpForSmallBorder + 5)};
             g.DrawLines(penLine, curvePoints1);
             g.DrawString("0", myFont, myBrush, widths - 5, GraphicsHeight - SpForSmallBorder + 5);
         }

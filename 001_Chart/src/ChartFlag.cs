@@ -540,12 +540,12 @@ namespace Chart
             // Plot extents are recalculated with a 25-pixel margin, or with the bar-graph border
             // when that special layout is active.
             this.FindHvLength(this.PixelRectWidth2, this.PixelRectWidth1,
-                                    this.GraphicsHeight - 25, 25);
+                                    this.GraphicsHeight - SpForSmallBorder, SpForSmallBorder);
             //Проверка на то, построен ли график боксов вискера.
             if (this.ChartView == enumChartView.BarGraph && this.Flag)
             {
                 this.FindHvLength(this.PixelRectWidth2, this.PixelRectWidth1,
-                            this.GraphicsHeight - BorderForBoxPlot, 25);
+                            this.GraphicsHeight - BorderForBoxPlot, SpForSmallBorder);
             }
             //Объявляем переменную для карандаша, которым будем рисовать
             //область отрисовки одомандов.
@@ -579,14 +579,14 @@ namespace Chart
                     if (MinX != MaxX)
                     {
                         MarkingXScale(this.PixelRectWidth1, this.PixelRectWidth2,
-                                        this.GraphicsHeight - 25);
+                                        this.GraphicsHeight - SpForSmallBorder);
                     }
                     if (MinX == MaxX)
                     {
                         this.MarkingX(this.PixelRectWidth1 +
                             (this.PixelRectWidth2 - this.PixelRectWidth1) / 2,
                             this.PixelRectWidth1 + (this.PixelRectWidth2 -
-                            this.PixelRectWidth1) / 2, this.GraphicsHeight - 25);
+                            this.PixelRectWidth1) / 2, this.GraphicsHeight - SpForSmallBorder);
                     }
                     //Отрисовывает текст на оси X.
                     this.DrawMarkingX(g);
@@ -654,16 +654,16 @@ namespace Chart
                 // 300, VLength 200, Amplitude 20 and Position 10: on is 300-25-(40+20)=215 and off
                 // is 255.
                 masPoint[jt].Y = Convert.ToInt32(GraphicsHeight - 
-                    25 - ((CalcPercentInPixel(Flag_Amplitude)) 
+                    SpForSmallBorder - ((CalcPercentInPixel(Flag_Amplitude)) 
                     + (CalcPercentInPixel(Flag_Series[i].Position))));
             }
             if (Flag_Series[i].SeriesData[jt].Y == false)
             {
-                masPoint[jt].Y = Convert.ToInt32(GraphicsHeight - 25 -
+                masPoint[jt].Y = Convert.ToInt32(GraphicsHeight - SpForSmallBorder -
                         CalcPercentInPixel(Flag_Series[i].Position));
             }
             //Проверка на случай, если одомандмандов вылетает за рамки.
-            if (masPoint[jt].Y < 25)
+            if (masPoint[jt].Y < SpForSmallBorder)
             {
                 masPoint[jt].Y = 23;
             }
