@@ -3165,7 +3165,7 @@ namespace Chart
               int zoomYOld = (int)Math.Round((GraphicsHeight - SpForSmallBorder - _mOldY) / YCoef + MinY, 0);
               int zoomYNew = (int)Math.Round((GraphicsHeight - SpForSmallBorder - _mNewY) / YCoef + MinY, 0);
               // Leaving the plot during a right drag stops panning. It resumes only after the
-              // buttons are released (see 2961).
+              // buttons are released (the e.Button == 0 test above).
               if (_mNewX > PixelRectWidth2 || _mNewX < PixelRectWidth1 || _mNewY > GraphicsHeight - SpForSmallBorder || _mNewY < SpForSmallBorder)
                 _fMuveGraphic = false;
               if (_fMuveGraphic)

@@ -432,8 +432,7 @@ namespace Chart
                 }                
             }
             // Equal min and max would divide by zero, so XCoef keeps its last value. For example,
-            // HLength 400 with X from 0 to 200 gives 2 pixels per unit. If HLength is an integer
-            // type, this is integer division.
+            // HLength 400 with X from 0 to 200 gives 2 pixels per unit.
             if (minFlagX != maxFlagX)
             {
                 XCoef = HLength / (maxFlagX - minFlagX);

@@ -57,8 +57,8 @@ namespace Chart
         void DrawToBitmap(int width, int height, out Bitmap bmp);
         void DrawToMetafile(int width, int height, EmfType emfType, out Metafile mf);
         /// <summary>
-        /// Select and deselect appear to drive which series are drawn, while enable and disable act
-        /// on a single index.
+        /// Select and deselect check or uncheck the legend boxes that choose which series are drawn;
+        /// disable shows a series and locks its box, enable unlocks it.
         /// </summary>
         void SelectAllSeries();
         void DeselectAllSeries();
