@@ -1922,14 +1922,14 @@ namespace Chart
         /// <summary>
         /// Процедура вычисления длин рабочей области
         /// </summary>
-        /// <param name="rect1">Правая граница</param>
-        /// <param name="rect">Левая граница</param>
-        /// <param name="rects1">Нижняя граница</param>
-        /// <param name="rects">Верхняя граница</param>
-        protected void FindHvLength(int rect1, int rect, int rects1, int rects)
+        /// <param name="right">Правая граница</param>
+        /// <param name="left">Левая граница</param>
+        /// <param name="bottom">Нижняя граница</param>
+        /// <param name="top">Верхняя граница</param>
+        protected void FindHvLength(int right, int left, int bottom, int top)
         {
-            HLength = Math.Abs(rect1 - rect);
-            VLength = Math.Abs(rects1 - rects);
+            HLength = Math.Abs(right - left);
+            VLength = Math.Abs(bottom - top);
         }
 
         /// <summary>
