@@ -245,16 +245,16 @@ namespace ProgrammerLibrary
         {
             m_jtagChain.selectedDevice = selectedDevice;
             m_jtagChain.IrDr = IrDr;
-            int num = IrDr.GetLength(0);
-            uint[] IrDr1 = new uint[num];
-            for (int i = 0; i < num; i++)
+            int deviceCount = IrDr.GetLength(0);
+            uint[] packedIrDr = new uint[deviceCount];
+            for (int i = 0; i < deviceCount; i++)
             {
                 // The cast to uint comes before the shift. Shifting the ushort directly would
                 // promote it to int, and the sign bit could be set for IR values of 0x8000 and
                 // above.
-                IrDr1[i] = (((uint)IrDr[i][0]) << 16) + IrDr[i][1];
+                packedIrDr[i] = (((uint)IrDr[i][0]) << 16) + IrDr[i][1];
             }
-            pp.PSoC3_SetJtagChainConfig((byte)selectedDevice, IrDr1, out m_sLastError);
+            pp.PSoC3_SetJtagChainConfig((byte)selectedDevice, packedIrDr, out m_sLastError);
         }
 
         /// <summary>
