@@ -1195,8 +1195,8 @@ namespace ProgrammerLibrary
                 // operation repeats it right after acquiring.
                 pp.Calibrate(0x01, out m_sLastError);
                 int flashSize;
-                bool bFamilyDeviceAmbiquity;
-                result = GetFlashSize_via_SiID(out flashSize, out bFamilyDeviceAmbiquity);
+                bool bPodFlashSize;
+                result = GetFlashSize_via_SiID(out flashSize, out bPodFlashSize);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
                 AppendTextToLog("", "Attempt Checksum for " + flashSize + " bytes device", false);
@@ -1282,8 +1282,8 @@ namespace ProgrammerLibrary
             for (int bankID = 0; bankID < banksNumber; bankID++)
             {
                 object oProt;
-                int numProtectionBytes;
-                result = pp.ReadProtection(bankID, out oProt, out numProtectionBytes, out m_sLastError);
+                int sscResult;
+                result = pp.ReadProtection(bankID, out oProt, out sscResult, out m_sLastError);
                 if (!SUCCEEDED(result))
                     return result;
 
@@ -1323,8 +1323,8 @@ namespace ProgrammerLibrary
                 for (int rowID = 0; rowID < rowNumber; rowID++)
                 {
                     object oBlock;
-                    int blockSizeByteActual;
-                    result = pp.ReadBlock(rowID, out oBlock, out blockSizeByteActual, out m_sLastError);
+                    int sscResult;
+                    result = pp.ReadBlock(rowID, out oBlock, out sscResult, out m_sLastError);
                     if (!SUCCEEDED(result))
                         return result;
 
@@ -1482,7 +1482,7 @@ namespace ProgrammerLibrary
         {
             /////// Get protection bytes from buffer!
             int rowNumber, bankNumber, blockSize;
-            pp.GetFlashCharacteristics(out blockSize, out rowNumber, out bankNumber, out m_sLastError);
+            pp.GetFlashCharacteristics(out blockSize, out bankNumber, out rowNumber, out m_sLastError);
             string[][] rows;
             PrintProtectionInBuffer(m_baFlashProtection, blockSize, out rows);
             AppendRangeToLog(rows);
@@ -1519,7 +1519,7 @@ namespace ProgrammerLibrary
                 throw new System.Exception();
 
             int blockSize, rowNumber, banksNumber;
-            pp.GetFlashCharacteristics(out blockSize, out rowNumber, out banksNumber, out m_sLastError);
+            pp.GetFlashCharacteristics(out blockSize, out banksNumber, out rowNumber, out m_sLastError);
 
             int totalBlocks = flashSize / blockSize;
             // In PSoC1 device, each bank has 64 blocks ( or 128 blocks), and shorter
@@ -1654,40 +1654,39 @@ namespace ProgrammerLibrary
         /// <summary>
         /// Writes blocks with a running global block index while the bank selection advances, and
         /// stops after flashSize / blockSize blocks. The last bank can therefore be partly skipped.
-        /// The flag named bErrors only marks that the write is complete.
         /// </summary>
         private int ProgramOnly(int flashSize)
         {
-            int regularRow;
+            int sscResult;
             int rowNumber, bankNumber, blockSize;
             int result = E_FAIL;
             pp.GetFlashCharacteristics(out blockSize, out bankNumber, out rowNumber, out m_sLastError);
-            int bankID = 0;
+            int blockID = 0;
 
             int progress = flashSize / blockSize;
             // In PSoC1 device, each bank has 64 rows (or 128 rows),
             // last bank has about 4 Kbyte SROM row
-            bool bErrors = false;
-            for (int row = 0; row < bankNumber; row++)
+            bool flashSizeCompleted = false;
+            for (int bankID = 0; bankID < bankNumber; bankID++)
             {
-                pp.SetBank(row, out m_sLastError);
+                pp.SetBank(bankID, out m_sLastError);
                 for (int block = 0; block < rowNumber; block++)
                 {
-                    result = pp.WriteBlockFromHex(bankID, block, out regularRow, out m_sLastError);
+                    result = pp.WriteBlockFromHex(blockID, block, out sscResult, out m_sLastError);
                     if (!SUCCEEDED(result))
                         return result;
 
-                    bankID++;
+                    blockID++;
 
-                    UpdateProgressBar(bankID, progress);
+                    UpdateProgressBar(blockID, progress);
 
-                    if (bankID >= progress)
+                    if (blockID >= progress)
                     {
-                        bErrors = true;
+                        flashSizeCompleted = true;
                         break; // could be at the end cause last bank has 4 Kbyte SROM         
                     }
                 }
-                if (bErrors)
+                if (flashSizeCompleted)
                     break;
             }
             return result;
@@ -1715,7 +1714,7 @@ namespace ProgrammerLibrary
                 
                 int flashSize;
                 string familyName, deviceName;
-                bool bFamilyDeviceAmbiquity;
+                bool bPodFlashSize;
                 // Auto-detection replaces the selected family and device with the detected ones.
                 // The hex size is then compared with the detected flash size, not the chosen one.
                 if (m_bAutoChipDetection)
@@ -1736,7 +1735,7 @@ namespace ProgrammerLibrary
 
                     pp.Calibrate(0x01, out m_sLastError);
 
-                    result = GetFlashSize_via_SiID(out flashSize, out bFamilyDeviceAmbiquity);
+                    result = GetFlashSize_via_SiID(out flashSize, out bPodFlashSize);
                     if (!SUCCEEDED(result))
                         throw new System.Exception();
                 }                
@@ -2019,9 +2018,9 @@ namespace ProgrammerLibrary
 
                 // Verify EraseBlock, any byte programmed is an error. Check whole block
                 object oBlock;
-                int blockSizeByteActual;
+                int sscResult;
 
-                result = pp.ReadBlock1(BankID, BlockID, out oBlock, out blockSizeByteActual, out m_sLastError);
+                result = pp.ReadBlock1(BankID, BlockID, out oBlock, out sscResult, out m_sLastError);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
@@ -2081,8 +2080,7 @@ namespace ProgrammerLibrary
         /// <summary>
         /// Compares each unprotected block with the hex data at blockID * rowSize, and erases and
         /// rewrites only the blocks that differ. blockID runs across banks while block is the index
-        /// within the current bank. bRowMatch is true when a byte differs, despite its name. Stops
-        /// after flashSize / rowSize blocks.
+        /// within the current bank. Stops after flashSize / rowSize blocks.
         /// </summary>
         int PatchInternal(out int protectedBlocks, out int matchedBlocks, out int distinctBlocks)
         {
@@ -2111,7 +2109,7 @@ namespace ProgrammerLibrary
             // In PSoC1 device, each bank has 64 blocks ( or 128 blocks), and shorter
             // last bank has about 4 Kbyte SROM block
             int blockID = 0;
-            bool bErrors = false;
+            bool flashSizeCompleted = false;
             for (int bankID = 0; bankID < bank; bankID++)
             {
                 pp.SetBank(bankID, out m_sLastError);
@@ -2126,10 +2124,10 @@ namespace ProgrammerLibrary
                     {
                         // Read the image of one flash row
                         object oBlock;
-                        int blockSizeByteActual;
+                        int sscResult;
                         // The read returns the block of the bank selected by SetBank above,
                         // addressed by its in-bank index.
-                        result = pp.ReadBlock(block, out oBlock, out blockSizeByteActual, out m_sLastError);
+                        result = pp.ReadBlock(block, out oBlock, out sscResult, out m_sLastError);
                         if (!SUCCEEDED(result))
                             return result;
 
@@ -2144,7 +2142,7 @@ namespace ProgrammerLibrary
 
                         // compare the two pieces verifying if they match
                         byte[] blockBufFromHex = oBlock as byte[];
-                        bool bRowMatch = false;
+                        bool bRowDiffers = false;
                         int index = blockBufFromHex.GetLowerBound( 0 );
                         int index1 = blockBufFromDevice.GetLowerBound( 0 );
                         for (int byteIndex = 0; byteIndex < rowSize; byteIndex++)
@@ -2153,21 +2151,21 @@ namespace ProgrammerLibrary
                             byte Db = blockBufFromDevice[index1 + byteIndex];
                             if (Hb != Db)
                             {
-                                bRowMatch = true;
+                                bRowDiffers = true;
                                 break;
                             }
                         }
 
                         // if they don't match, reprogram that row
-                        if (bRowMatch)
+                        if (bRowDiffers)
                         {
                             distinctBlocks++;
 
-                            result = pp.EraseBlock(block, out blockSizeByteActual, out m_sLastError);
+                            result = pp.EraseBlock(block, out sscResult, out m_sLastError);
                             if (!SUCCEEDED(result))
                                 return result;
 
-                            result = pp.WriteBlock(block, blockBufFromHex, out blockSizeByteActual, out m_sLastError);
+                            result = pp.WriteBlock(block, blockBufFromHex, out sscResult, out m_sLastError);
                             if (!SUCCEEDED(result))
                                 return result;
                         }
@@ -2183,11 +2181,11 @@ namespace ProgrammerLibrary
 
                     if (blockID >= totalBlocks)
                     {
-                        bErrors = true;
+                        flashSizeCompleted = true;
                         break; // could be at the end cause last bank has 4 Kbyte SROM         
                     }
                 }
-                if (bErrors)
+                if (flashSizeCompleted)
                     break; 
             }
             return result;
@@ -2216,8 +2214,8 @@ namespace ProgrammerLibrary
 
                 // Check flash size
                 int flashSize;
-                bool bFamilyDeviceAmbiquity;
-                result = GetFlashSize_via_SiID(out flashSize, out bFamilyDeviceAmbiquity);
+                bool bPodFlashSize;
+                result = GetFlashSize_via_SiID(out flashSize, out bPodFlashSize);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
@@ -2557,7 +2555,7 @@ namespace ProgrammerLibrary
             for (int findex = sonosArrays.GetLowerBound(1); findex <= sonosArrays.GetUpperBound(1); findex++)
             {
                 int arrayID = (int)sonosArrays.GetValue(0, findex);
-                int miliw = (int)sonosArrays.GetValue(1, findex);
+                int arraySize = (int)sonosArrays.GetValue(1, findex);
                 int rowSize, rowsPerArray, eccPresence;
                 result = pp.PSoC3_GetFlashArrayInfo(arrayID, out rowSize, out rowsPerArray, out eccPresence, out m_sLastError);
                 if (!SUCCEEDED(result))
@@ -2725,12 +2723,12 @@ namespace ProgrammerLibrary
             if (!SUCCEEDED(result))
                 return result;
             System.Array farrays = (oSonosArrays as System.Array);
-            int blockID = 0;
+            int totalRows = 0;
             int rowCounter = 0;
             int progress = 0;
             bool bFLashDataComplete = false;
-            // The row count is written into blockID, and it is not used again in this method.
-            result = GetTotalFlashRowsCount(flashSize, out blockID);
+            // The row count is written into totalRows, and it is not used again in this method.
+            result = GetTotalFlashRowsCount(flashSize, out totalRows);
             m_arraysFlash.Clear();
 
             for (int findex = farrays.GetLowerBound(1); findex <= farrays.GetUpperBound(1); findex++)
@@ -2977,7 +2975,7 @@ namespace ProgrammerLibrary
             for (int findex = arrays.GetLowerBound(1); findex <= arrays.GetUpperBound(1); findex++)
             {
                 int arrayID = (int)arrays.GetValue(0, findex);
-                int miliw = (int)arrays.GetValue(1, findex);
+                int arraySize = (int)arrays.GetValue(1, findex);
                 int rowSize, rowsPerArray, eccPresence;
                 result = pp.PSoC3_GetFlashArrayInfo(arrayID, out rowSize, out rowsPerArray, out eccPresence, out m_sLastError);
                 if (!SUCCEEDED(result))
@@ -3258,7 +3256,7 @@ namespace ProgrammerLibrary
             for (int findex = farrays.GetLowerBound(1); findex <= farrays.GetUpperBound(1); findex++)
             {
                 int arrayID = (int)farrays.GetValue(0, findex);
-                int miliw = (int)farrays.GetValue(1, findex);
+                int arraySize = (int)farrays.GetValue(1, findex);
                 int rowSize, rowsPerArray, eccPresence;
                 result = pp.PSoC3_GetFlashArrayInfo(arrayID, out rowSize, out rowsPerArray, out eccPresence, out m_sLastError);
                 if (!SUCCEEDED(result))
@@ -3728,7 +3726,7 @@ namespace ProgrammerLibrary
             for (int findex = arrays.GetLowerBound(1); findex <= arrays.GetUpperBound(1); findex++)
             {
                 int arrayID = (int)arrays.GetValue(0, findex);
-                int miliw = (int)arrays.GetValue(1, findex);
+                int arraySize = (int)arrays.GetValue(1, findex);
                 int rowSize = 0, rowsPerArray = 0, eccPresence = 0;
 
                 result = pp.PSoC3_GetFlashArrayInfo(arrayID, out rowSize, out rowsPerArray, out eccPresence, out m_sLastError);
@@ -3834,7 +3832,7 @@ namespace ProgrammerLibrary
             {
                 // read the .hex file
                 int flashSize;
-                bool bFamilyDeviceAmbiquity;
+                bool bPodFlashSize;
                 // flashSize first receives the hex size and is then replaced by the size derived
                 // from the silicon ID. Unlike the classic Patch, no hex/device size match is
                 // required here.
@@ -3846,7 +3844,7 @@ namespace ProgrammerLibrary
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
-                result = GetFlashSize_via_SiID(out flashSize, out bFamilyDeviceAmbiquity);
+                result = GetFlashSize_via_SiID(out flashSize, out bPodFlashSize);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
