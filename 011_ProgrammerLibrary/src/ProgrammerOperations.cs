@@ -2143,12 +2143,12 @@ namespace ProgrammerLibrary
                         // compare the two pieces verifying if they match
                         byte[] blockBufFromHex = oBlock as byte[];
                         bool bRowDiffers = false;
-                        int index = blockBufFromHex.GetLowerBound( 0 );
-                        int index1 = blockBufFromDevice.GetLowerBound( 0 );
+                        int hexStart = blockBufFromHex.GetLowerBound( 0 );
+                        int deviceStart = blockBufFromDevice.GetLowerBound( 0 );
                         for (int byteIndex = 0; byteIndex < rowSize; byteIndex++)
                         {
-                            byte Hb = blockBufFromHex[index + byteIndex];
-                            byte Db = blockBufFromDevice[index1 + byteIndex];
+                            byte Hb = blockBufFromHex[hexStart + byteIndex];
+                            byte Db = blockBufFromDevice[deviceStart + byteIndex];
                             if (Hb != Db)
                             {
                                 bRowDiffers = true;
@@ -2646,8 +2646,8 @@ namespace ProgrammerLibrary
             {
                 try
                 {
-                    String msgError1;
-                    pp.PSoC3_ReleaseChip(out msgError1);
+                    String releaseError;
+                    pp.PSoC3_ReleaseChip(out releaseError);
                 }
                 catch {}
             }
@@ -2845,9 +2845,9 @@ namespace ProgrammerLibrary
             for (int userNvlIndex = 0; userNvlIndex < m_arraysNVL.Count; userNvlIndex++)
             {
                 String sData = "   Data: ";
-                for (int index1 = 0; index1 < m_arraysNVL[userNvlIndex].data.Length; index1++)
+                for (int byteIndex = 0; byteIndex < m_arraysNVL[userNvlIndex].data.Length; byteIndex++)
                 {
-                    sData += (m_arraysNVL[userNvlIndex].data[index1].ToString("X2") + " ");
+                    sData += (m_arraysNVL[userNvlIndex].data[byteIndex].ToString("X2") + " ");
                 }
                 AppendTextToLog("",sData, false);
                 AppendTextToLog("", "ArrayID: " + m_arraysNVL[userNvlIndex].arrayID.ToString("X2"), false);
@@ -2897,8 +2897,8 @@ namespace ProgrammerLibrary
             {
                 try
                 {
-                    String msgError1;
-                    pp.PSoC3_ReleaseChip(out msgError1);
+                    String releaseError;
+                    pp.PSoC3_ReleaseChip(out releaseError);
                 }
                 catch {}
             }
@@ -3051,11 +3051,11 @@ namespace ProgrammerLibrary
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
-                bool result1;
-                result = CheckHexAndDeviceCompatibility(out result1);
+                bool bCompatible;
+                result = CheckHexAndDeviceCompatibility(out bCompatible);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
-                if (!result1)
+                if (!bCompatible)
                     throw new System.ApplicationException();
 
                 int flashBlockVerify = 0;
@@ -3115,8 +3115,8 @@ namespace ProgrammerLibrary
             {
                 try
                 {
-                    String msgError1;
-                    pp.PSoC3_ReleaseChip(out msgError1);
+                    String releaseError;
+                    pp.PSoC3_ReleaseChip(out releaseError);
                 }
                 catch {}
             }
@@ -3287,8 +3287,8 @@ namespace ProgrammerLibrary
                     break;
                 Thread.Sleep(1);
             } // for arrays
-            String msgError1;
-            pp.PSoC3_DebugPortConfig(0x00, out msgError1);
+            String portConfigError;
+            pp.PSoC3_DebugPortConfig(0x00, out portConfigError);
             return result;
         }
 
@@ -3337,11 +3337,11 @@ namespace ProgrammerLibrary
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
-                bool result1;
-                result = CheckHexAndDeviceCompatibility(out result1);
+                bool bCompatible;
+                result = CheckHexAndDeviceCompatibility(out bCompatible);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
-                if (!result1)
+                if (!bCompatible)
                     throw new System.ApplicationException();
 
                 UpdateIGenProg(3, "Erasing...");
@@ -3411,13 +3411,13 @@ namespace ProgrammerLibrary
                     throw new System.ApplicationException();
                 }
 
-                bool bNvlProgrammed2 = false;
+                bool bWoNvlProgrammed = false;
                 // program WO NVL
-                result = ProgramNvlArrays(enumSonosArrays.ARRAY_NVL_WO_LATCHES, out bNvlProgrammed2);
+                result = ProgramNvlArrays(enumSonosArrays.ARRAY_NVL_WO_LATCHES, out bWoNvlProgrammed);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
-                if (bNvlProgrammed2)
+                if (bWoNvlProgrammed)
                 {
                     String sStatusNvlP2 = "Programming of WO NVL Succeeded";
                     AppendTextToLog("", sStatusNvlP2, false);
@@ -3470,8 +3470,8 @@ namespace ProgrammerLibrary
             {
                 try
                 {
-                    String msgError1;
-                    pp.PSoC3_ReleaseChip(out msgError1);
+                    String releaseError;
+                    pp.PSoC3_ReleaseChip(out releaseError);
                 }
                 catch { }
             }
@@ -3531,8 +3531,8 @@ namespace ProgrammerLibrary
             {
                 try
                 {
-                    String msgError1;
-                    pp.PSoC3_ReleaseChip(out msgError1);
+                    String releaseError;
+                    pp.PSoC3_ReleaseChip(out releaseError);
                 }
                 catch { }
             }
@@ -3848,11 +3848,11 @@ namespace ProgrammerLibrary
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
 
-                bool result1;
-                result = CheckHexAndDeviceCompatibility(out result1);
+                bool bCompatible;
+                result = CheckHexAndDeviceCompatibility(out bCompatible);
                 if (!SUCCEEDED(result))
                     throw new System.Exception();
-                if (!result1)
+                if (!bCompatible)
                     throw new System.ApplicationException();
 
                 AppendTextToLog("", "Patching Starting...", false);
