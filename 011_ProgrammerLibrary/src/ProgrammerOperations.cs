@@ -877,7 +877,7 @@ namespace ProgrammerLibrary
             {
                 // Try to match other device families
                 Object oDeviceList;
-                result = pp.GetDeviceMatchedList((Object)sID, out oDeviceList, out m_sLastError);
+                result = pp.GetDeviceMatchedList(sID, out oDeviceList, out m_sLastError);
                 if (SUCCEEDED(result))
                 {
                     String[] deviceList = oDeviceList as String[];
@@ -930,7 +930,7 @@ namespace ProgrammerLibrary
             byte[] sID = oSID as byte[];
 
             object oDeviceList;
-            result = pp.GetDeviceMatchedList((Object)sID, out oDeviceList, out m_sLastError);
+            result = pp.GetDeviceMatchedList(sID, out oDeviceList, out m_sLastError);
             if (!SUCCEEDED(result))
             {
                 String sMsgFmt;
@@ -1422,10 +1422,10 @@ namespace ProgrammerLibrary
                 sAddressProt = ((protRowIndex * (4*BlockSize)).ToString("x4") + ":");
                 for (int protByte = 0; protByte < 4; protByte++)
                 {
-                    int protValue = (int)protectionImage[protRowIndex + protByte];
+                    int protValue = protectionImage[protRowIndex + protByte];
                     for (int shiftIndex = 0; shiftIndex < 4; shiftIndex++, protValue >>= 2)
                     {
-                        int protCode = (int)(protValue & 0x03);
+                        int protCode = protValue & 0x03;
                         char protMark;
                         switch (protCode)
                         {
@@ -1470,7 +1470,7 @@ namespace ProgrammerLibrary
                     }
                     else
                     {
-                        int value = (int)flashImage[startIndex + byteIndex];
+                        int value = flashImage[startIndex + byteIndex];
                         sAddress += (" " + value.ToString("x2"));
                     }
                 }
@@ -2307,7 +2307,7 @@ namespace ProgrammerLibrary
         /// </summary>
         bool IsPSoC3ES3(byte[] jtagID)
         {
-            if ((GetGenerationByJtagID(jtagID) == LEOPARD_ID) && ((int)((jtagID[0] & 0xF0) >> 4) >= 1)) 
+            if ((GetGenerationByJtagID(jtagID) == LEOPARD_ID) && (((jtagID[0] & 0xF0) >> 4) >= 1)) 
                 return true;
             return false;
         }
