@@ -364,7 +364,7 @@ namespace ProgrammerLibrary
             result = pp.GetPower(out power, out m_sLastError);
             if (SUCCEEDED(result))
                 UpdatePowerStatus(power);
-            return 0;         // Success
+            return S_OK;
         }
 
         /// <summary>
@@ -2353,7 +2353,7 @@ namespace ProgrammerLibrary
         /// </summary>
         private int GetPSoC3_RevisionID(out int revIDfromChip )
         {
-            int result = 0;
+            int result = S_OK;
             revIDfromChip = 0;
             try
             {
@@ -2395,7 +2395,7 @@ namespace ProgrammerLibrary
             if (m_iStrict == 0)
             {
                 result = true;
-                return 0; // S_OK
+                return S_OK;
             }
 
             // Check acquired device
@@ -2428,7 +2428,7 @@ namespace ProgrammerLibrary
             {
                 m_sLastError = "The hex file does not match with the acquired device, please check the device";
                 AppendTextToLog("ERROR! -->", m_sLastError, false);
-                return 0; // S_OK
+                return S_OK;
             }
 
             ReadHex_ExtraInfo(out revIDhex, out debugEnable);
@@ -2482,7 +2482,7 @@ namespace ProgrammerLibrary
                     "before production.", false);
             }
 
-            return 0; // S_OK
+            return S_OK;
         }
 
         // Get number of rows needs to be erased in flash
@@ -2540,7 +2540,7 @@ namespace ProgrammerLibrary
         // Get flash checksum
         private int PSoC3_CheckSum_Internal(int flashSize, out uint cs)
         {
-            int result = 0;
+            int result = S_OK;
             cs = 0;
             object oSonosArrays;
             result = pp.PSoC3_GetSonosArrays(enumSonosArrays.ARRAY_FLASH, out oSonosArrays, out m_sLastError);
