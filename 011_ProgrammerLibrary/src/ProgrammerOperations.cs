@@ -313,8 +313,7 @@ namespace ProgrammerLibrary
         // SID text representation
         private string ConvertSidToStr(byte[] sID)
         {
-            string str = sID[0].ToString("X2") + " " + sID[1].ToString("X2") + " " + sID[2].ToString("X2") + " " + sID[3].ToString("X2");
-            return str;
+            return sID[0].ToString("X2") + " " + sID[1].ToString("X2") + " " + sID[2].ToString("X2") + " " + sID[3].ToString("X2");
         }
 
         /// <summary>
@@ -590,8 +589,7 @@ namespace ProgrammerLibrary
             }
             if (!SUCCEEDED(result))
             {
-                string sFmt = "Selected device " + m_ActiveDevice.deviceName + " is not supported by this programmer";
-                m_sLastError = sFmt;
+                m_sLastError = "Selected device " + m_ActiveDevice.deviceName + " is not supported by this programmer";
                 return result;
             }
 
@@ -933,9 +931,7 @@ namespace ProgrammerLibrary
             result = pp.GetDeviceMatchedList(sID, out oDeviceList, out m_sLastError);
             if (!SUCCEEDED(result))
             {
-                String sMsgFmt;
-                sMsgFmt = "Detected SiliconID: \"" + ConvertSidToStr(sID) + "\" is not in database";
-                AppendTextToLog("", sMsgFmt, false);
+                AppendTextToLog("", "Detected SiliconID: \"" + ConvertSidToStr(sID) + "\" is not in database", false);
                 return result;
             }
 
@@ -1958,9 +1954,7 @@ namespace ProgrammerLibrary
             try
             {
                 // report running result
-                string sFmt = "";
-                sFmt = "Erasing Block: BankID = " + BankID + ", BlockID = " + BlockID;
-                AppendTextToLog("", sFmt, false);
+                AppendTextToLog("", "Erasing Block: BankID = " + BankID + ", BlockID = " + BlockID, false);
 
                 // Acquire device
                 result = AcquireDevice();
@@ -2297,8 +2291,7 @@ namespace ProgrammerLibrary
         /////////////////// PSoC3 family ///////////////////////
         int GetGenerationByJtagID(byte[] JtagID)
         {
-            int gen = (((JtagID[0] & 0x0F) << 4) | ((JtagID[1] & 0xF0) >> 4));
-            return gen;
+            return ((JtagID[0] & 0x0F) << 4) | ((JtagID[1] & 0xF0) >> 4);
         }
 
         /// <summary>
@@ -3419,8 +3412,7 @@ namespace ProgrammerLibrary
 
                 if (bWoNvlProgrammed)
                 {
-                    String sStatusNvlP2 = "Programming of WO NVL Succeeded";
-                    AppendTextToLog("", sStatusNvlP2, false);
+                    AppendTextToLog("", "Programming of WO NVL Succeeded", false);
                 }
 
                 UpdateIGenProg(7, "Succeeded!");
@@ -3550,8 +3542,7 @@ namespace ProgrammerLibrary
             hr = pp.PSoC3_GetJtagID(out oSID, out m_sLastError);
             if (!SUCCEEDED(hr))
                 return bSupported;
-            byte[] ID = oSID as byte[];
-            return IsPSoC3ES3(ID);
+            return IsPSoC3ES3(oSID as byte[]);
         }
 
         ///////////////////// PSoC3_ERASEROW ////// 
@@ -3564,9 +3555,7 @@ namespace ProgrammerLibrary
             try
             {
                 // report running result
-                string sFmt = "";
-                sFmt = "Erasing Row: ArrayID = " + arrayID + ", rowID = " + rowID;
-                AppendTextToLog("", sFmt, false);
+                AppendTextToLog("", "Erasing Row: ArrayID = " + arrayID + ", rowID = " + rowID, false);
 
                 // Acquire device
                 result = AcquireDevice();
