@@ -313,7 +313,7 @@ namespace PSoC_Programmer
                 return false;
             // The CLSID is taken from the type registered for the ProgID. A null type means the
             // programmer is not registered, and creation is skipped.
-            Guid CLSID_jDIController = new Guid(t.GUID.ToByteArray());
+            Guid CLSID_GenProg = new Guid(t.GUID.ToByteArray());
             // IID_IUnknown: the object is requested through IUnknown and cast to IGenProg
             // afterwards, so the server is not asked for the dispatch interface at creation.
             Guid IID_unk = new Guid("00000000-0000-0000-C000-000000000046");
@@ -321,7 +321,7 @@ namespace PSoC_Programmer
             // Either an in-process or an out-of-process (local) server is accepted. The flags are
             // OR-ed, and COM picks whichever is registered.
             int hr = Ole32Methods.CoCreateInstance(
-                ref CLSID_jDIController,
+                ref CLSID_GenProg,
                 null,
                 Ole32Methods.CLSCTX.CLSCTX_INPROC_SERVER | Ole32Methods.CLSCTX.CLSCTX_LOCAL_SERVER,
                 ref IID_unk,
