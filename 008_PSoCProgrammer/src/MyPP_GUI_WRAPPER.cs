@@ -394,9 +394,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 			
-			Int32 ret = ppGUI.AutoSetPortName(portName);
-			
-            return ret;
+			return ppGUI.AutoSetPortName(portName);
         }
 
         public Int32 AutoSetDeviceFamily(String familyName)
@@ -404,9 +402,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
             
-            Int32 ret = ppGUI.AutoSetDeviceFamily(familyName);
-
-            return ret;
+            return ppGUI.AutoSetDeviceFamily(familyName);
         }
 
         public Int32 AutoShowGUI()
@@ -414,9 +410,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoShowGUI();
-
-            return ret;
+            return ppGUI.AutoShowGUI();
         }
 
         public Int32 SetHexFilePath(String hexFilePath)
@@ -424,9 +418,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetHexFilePath(hexFilePath);
-
-            return ret;
+            return ppGUI.SetHexFilePath(hexFilePath);
         }
 
         public Int32 AutoSetDevice(String deviceName)
@@ -434,9 +426,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoSetDevice(deviceName);
-
-            return ret;
+            return ppGUI.AutoSetDevice(deviceName);
         }
 
         public Int32 AutoAcquire(Int16 mode)
@@ -444,9 +434,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoAcquire(mode);
-
-            return ret;
+            return ppGUI.AutoAcquire(mode);
         }
 
         public Int32 GetLastError(out String strError)
@@ -457,9 +445,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetLastError(out strError);
-
-            return ret;
+            return ppGUI.GetLastError(out strError);
         }
 
         public Int32 AutoSetVoltage(Int16 nVoltage)
@@ -467,9 +453,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoSetVoltage(nVoltage);
-
-            return ret;
+            return ppGUI.AutoSetVoltage(nVoltage);
         }
 
         public Int32 AutoProgram()
@@ -477,9 +461,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoProgram();
-
-            return ret;
+            return ppGUI.AutoProgram();
 
         }
 
@@ -488,9 +470,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.IsBusy();
-
-            return ret;
+            return ppGUI.IsBusy();
         }
 
         public Int32 AutoVerify()
@@ -498,9 +478,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoVerify();
-
-            return ret;
+            return ppGUI.AutoVerify();
         }
 
         /// <summary>
@@ -511,9 +489,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int16 ret = ppGUI.AutoGetCheckSum();
-
-            return ret;
+            return ppGUI.AutoGetCheckSum();
        }
 
         public Int32 AutoRead(String readFilePath)
@@ -521,9 +497,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoRead(readFilePath);
-
-            return ret;
+            return ppGUI.AutoRead(readFilePath);
         }
 
         public Int32 AutoRun()
@@ -531,9 +505,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoRun();
-
-            return ret;
+            return ppGUI.AutoRun();
        }
 
         public Int32 AutoHideGUI()
@@ -541,9 +513,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.AutoHideGUI();
-
-            return ret;
+            return ppGUI.AutoHideGUI();
         }
 
         public Int32 SetProtocol(CyTransferMode protocol)
@@ -551,9 +521,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetProtocol(protocol);
-
-            return ret;
+            return ppGUI.SetProtocol(protocol);
         }
 
         public Int32 GetProtocol(out CyTransferMode protocol)
@@ -564,9 +532,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetProtocol(out protocol);
-
-            return ret;
+            return ppGUI.GetProtocol(out protocol);
         }
 
         public Int32 SetProgramMode(enumProgramMode mode)
@@ -574,9 +540,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetProgramMode(mode);
-
-            return ret;
+            return ppGUI.SetProgramMode(mode);
         }
 
         public Int32 GetProgramMode(out enumProgramMode mode)
@@ -586,9 +550,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetProgramMode(out mode);
-
-            return ret;
+            return ppGUI.GetProgramMode(out mode);
         }
 
 
@@ -597,9 +559,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetPower(mode, voltage);
-
-            return ret;
+            return ppGUI.SetPower(mode, voltage);
         }
 
         public Int32 GetPower(out enumVccSource mode, out CyVTargVoltage voltage)
@@ -611,9 +571,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetPower(out mode, out voltage);
-
-            return ret;
+            return ppGUI.GetPower(out mode, out voltage);
         }
 
         public Int32 SetClockSpeed(CyJtagClock speed)
@@ -621,9 +579,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetClockSpeed(speed);
-
-            return ret;
+            return ppGUI.SetClockSpeed(speed);
         }
 
         public Int32 GetClockSpeed(out CyJtagClock speed)
@@ -633,9 +589,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetClockSpeed(out speed);
-
-            return ret;
+            return ppGUI.GetClockSpeed(out speed);
         }
 
         public Int32 SetVerification(enumSwitch mode)
@@ -643,9 +597,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetVerification(mode);
-
-            return ret;
+            return ppGUI.SetVerification(mode);
         }
 
         public Int32 GetVerification(out enumSwitch mode)
@@ -654,9 +606,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetVerification(out mode);
-
-            return ret;
+            return ppGUI.GetVerification(out mode);
         }
 
         public Int32 SetOverride(enumSwitch mode)
@@ -664,9 +614,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetOverride(mode);
-
-            return ret;
+            return ppGUI.SetOverride(mode);
         }
 
         public Int32 GetOverride(out enumSwitch mode)
@@ -675,9 +623,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetOverride(out mode);
-
-            return ret;
+            return ppGUI.GetOverride(out mode);
         }
 
         public Int32 SetAutoDetection(enumSwitch mode)
@@ -685,9 +631,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetAutoDetection(mode);
-
-            return ret;
+            return ppGUI.SetAutoDetection(mode);
         }
 
         public Int32 GetAutoDetection(out enumSwitch mode)
@@ -696,9 +640,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.GetAutoDetection(out mode);
-
-            return ret;
+            return ppGUI.GetAutoDetection(out mode);
         }
 
         public Int32 SetMp3Handle(Int64 mp3Handle)
@@ -706,9 +648,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetMp3Handle(mp3Handle);
-
-            return ret;
+            return ppGUI.SetMp3Handle(mp3Handle);
         }
 
 		public Int32 SetProcessID(Int32 processID)
@@ -716,9 +656,7 @@ namespace PSoC_Programmer
 			if (ppGUI == null)
 				return -1;
 	
-			Int32 ret = ppGUI.SetProcessID(processID);
-
-			return ret;
+			return ppGUI.SetProcessID(processID);
 		}
 	
         public Int32 SetHexFile(String hexFile)
@@ -726,9 +664,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetHexFile(hexFile);
-
-            return ret;
+            return ppGUI.SetHexFile(hexFile);
         }
 
         public Int32 ClosePort()
@@ -736,9 +672,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.ClosePort();
-
-            return ret;
+            return ppGUI.ClosePort();
         }
 
         public Int32 SetJtagChainConfig(Int32 selectedDevice, UInt16[] Ir, UInt16[] Dr)
@@ -746,9 +680,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.SetJtagChainConfig(selectedDevice, Ir, Dr);
-
-            return ret;
+            return ppGUI.SetJtagChainConfig(selectedDevice, Ir, Dr);
         }
 
         public Int32 StartProgram(String portName)
@@ -756,9 +688,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.StartProgram(portName);
-
-            return ret;
+            return ppGUI.StartProgram(portName);
         }
 
         public Int32 Abort()
@@ -766,9 +696,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI.Abort();
-
-            return ret;
+            return ppGUI.Abort();
         }
 
         public Int32 StopPP()
@@ -809,9 +737,7 @@ namespace PSoC_Programmer
             if (ppGUI == null)
                 return -1;
 
-            Int32 ret = ppGUI._StartSelfTerminator(clientProcessID);
-
-            return ret;
+            return ppGUI._StartSelfTerminator(clientProcessID);
         }
     }
 }
