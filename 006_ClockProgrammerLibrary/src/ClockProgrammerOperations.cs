@@ -128,12 +128,12 @@ namespace ClockProgrammerLibrary
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                d += value;
+                appendTextToLogHandlers += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                d -= value;
+                appendTextToLogHandlers -= value;
             }
         }
 
@@ -144,12 +144,12 @@ namespace ClockProgrammerLibrary
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                e += value;
+                appendRangeToLogHandlers += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                e -= value;
+                appendRangeToLogHandlers -= value;
             }
         }
         #endregion
@@ -165,8 +165,8 @@ namespace ClockProgrammerLibrary
         public const int E_FAIL = -1;
 
         private PSoCProgrammerCOM_ObjectClass pp;
-        private SetLogDelegate d;
-        private SetLogRangeDelegate e;
+        private SetLogDelegate appendTextToLogHandlers;
+        private SetLogRangeDelegate appendRangeToLogHandlers;
 
         ActiveDevice m_ActiveDevice;
 
@@ -300,7 +300,7 @@ namespace ClockProgrammerLibrary
         /// </summary>
         private void AppendTextToLog(string actions, string results, bool showTime)
         {
-            SetLogDelegate handler = d;
+            SetLogDelegate handler = appendTextToLogHandlers;
             if (handler != null)
             {
                 handler(actions, results, showTime);
@@ -309,7 +309,7 @@ namespace ClockProgrammerLibrary
 
         private void AppendRangeToLog(string[][] rows)
         {
-            SetLogRangeDelegate handler = e;
+            SetLogRangeDelegate handler = appendRangeToLogHandlers;
             if (handler != null)
             {
                 handler(rows);
