@@ -356,7 +356,7 @@ namespace ClockProgrammerLibrary
 
                 return status;
             }
-            return 0;
+            return S_OK;
         }
 
         public int Disconnect()
@@ -419,7 +419,7 @@ namespace ClockProgrammerLibrary
                 return status;
             }
 
-            if (status == 0)
+            if (status == S_OK)
             {
                 led_CHK_OK();
             }
@@ -471,7 +471,7 @@ namespace ClockProgrammerLibrary
                             }
                         }
                     }
-                    status = 0;
+                    status = S_OK;
                     AppendTextToLog("Active JEDEC file set", m_sLoadJedFile, true);
 
                 }
@@ -638,7 +638,7 @@ namespace ClockProgrammerLibrary
 
                 return E_FAIL;
             }
-            return 0;
+            return S_OK;
         }
 
         public int Read()
@@ -673,7 +673,7 @@ namespace ClockProgrammerLibrary
                 return status;
             }
 
-            if (status == 0)
+            if (status == S_OK)
             {
                 led_CHK_OK();
             }
@@ -716,7 +716,7 @@ namespace ClockProgrammerLibrary
                 return status;
             }
 
-            if (status == 0)
+            if (status == S_OK)
             {
                 led_CHK_OK();
             }
@@ -787,7 +787,7 @@ namespace ClockProgrammerLibrary
             }
 
             // LEDs are updated only when no exception occurred. The catch returns first.
-            if (status == 0)
+            if (status == S_OK)
             {
                 led_CHK_OK();
                 led_PROG_OK();
