@@ -823,9 +823,8 @@ namespace ClockProgrammerLibrary
         /// </summary>
         private void updateCurStatusRegister(currentStatusRegister StatusType)
         {
-            int tempSend = (int)StatusType;
-            int[] regSend = { curStatusRegAddr, tempSend };
-            object sendData = (object)regSend;
+            int[] regSend = { curStatusRegAddr, (int)StatusType };
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
         }
@@ -839,7 +838,7 @@ namespace ClockProgrammerLibrary
         private int checkStatusRegister(int sentCMD)
         {
             int[] regSend = { (int)statusRegister.CMD_REG };
-            object sendData = (object)regSend;
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -893,7 +892,7 @@ namespace ClockProgrammerLibrary
             }
 
             regSend = new int[] { commandAddr, CMD };
-            sendData = (object)regSend;
+            sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -936,7 +935,7 @@ namespace ClockProgrammerLibrary
         {
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_LED_PE;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
             bool result = true;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
@@ -975,7 +974,7 @@ namespace ClockProgrammerLibrary
         {
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_LED_PO;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
             bool result = true;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
@@ -1014,7 +1013,7 @@ namespace ClockProgrammerLibrary
         {
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_LED_CHECK;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
             bool result = true;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
@@ -1055,7 +1054,7 @@ namespace ClockProgrammerLibrary
 
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_RESET;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1100,7 +1099,7 @@ namespace ClockProgrammerLibrary
 
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_DB_DETECT;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1166,7 +1165,7 @@ namespace ClockProgrammerLibrary
 
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_BLANK_CHK;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1219,7 +1218,7 @@ namespace ClockProgrammerLibrary
 
             int CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_READ_DATA;
             int[] regSend = { commandAddr, CMD };
-            object sendData = (object)regSend;
+            object sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1406,7 +1405,7 @@ namespace ClockProgrammerLibrary
 
             CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_WRITE_DATA;
             regSend = new int[] { commandAddr, CMD };
-            sendData = (object)regSend;
+            sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1457,7 +1456,7 @@ namespace ClockProgrammerLibrary
                 }
                 jumpCnt += bytes;
 
-                sendData = (object)regSend;
+                sendData = regSend;
                 pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
             }
 
@@ -1504,7 +1503,7 @@ namespace ClockProgrammerLibrary
 
             CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_PROG_PULSE;
             regSend = new int[] { commandAddr, CMD };
-            sendData = (object)regSend;
+            sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 
@@ -1547,7 +1546,7 @@ namespace ClockProgrammerLibrary
 
             CMD = (m_ActiveDevice.deviceFamily << 4) | (int)command.CMD_MARGIN_LOAD;
             regSend = new int[] { commandAddr, CMD };
-            sendData = (object)regSend;
+            sendData = regSend;
 
             pp.I2C_SendData(commandAddr, sendData, out m_sLastError);
 

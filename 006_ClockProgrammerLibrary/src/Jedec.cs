@@ -75,7 +75,7 @@ namespace ClockProgrammerLibrary
             {
                 // Stage 0 takes the character code plus the feedback; the shift below then moves
                 // every stage up one place.
-                listReg[0] =  (ushort)((int)Content[i] + newBit);
+                listReg[0] =  (ushort)(Content[i] + newBit);
                 listReg[3] = (ushort)(listReg[2] + newBit);
                 listReg[6] = (ushort)(listReg[5] + newBit);
                 listReg[9] = (ushort)(listReg[8] + newBit);
