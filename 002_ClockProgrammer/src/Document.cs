@@ -118,9 +118,9 @@ namespace Clock_Programmer
 			catch ( Exception ex )
 			{
 				AppendLog( "Log is not saved", ex.Message, true );
-				return -1;
+				return ClockProgrammerOperations.E_FAIL;
 			}
-			return 0;
+			return ClockProgrammerOperations.S_OK;
 		}
 	}
 }
