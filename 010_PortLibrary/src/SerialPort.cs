@@ -626,55 +626,55 @@ namespace PortLibrary
 		/// This backing delegate is updated with a compare-exchange loop, so handlers can be added
 		/// or removed from several threads without losing a concurrent change.
 		/// </summary>
-		private DeviceChangedHandler e;
+		private DeviceChangedHandler m_deviceArrived;
 
 		public event DeviceChangedHandler DeviceArrived
 		{
 			add
 			{
-				DeviceChangedHandler eOld;
-				DeviceChangedHandler eNew;
+				DeviceChangedHandler oldHandler;
+				DeviceChangedHandler newHandler;
 				do{
 					// A snapshot is taken and the swap retries if another thread replaced the
 					// delegate in between.
-					eOld = e;
-					eNew = (DeviceChangedHandler) Delegate.Combine(eOld, value);
-				}while(eOld != System.Threading.Interlocked.CompareExchange(ref e, eNew, eOld));
+					oldHandler = m_deviceArrived;
+					newHandler = (DeviceChangedHandler) Delegate.Combine(oldHandler, value);
+				}while(oldHandler != System.Threading.Interlocked.CompareExchange(ref m_deviceArrived, newHandler, oldHandler));
 			}
 
 			remove
 			{
-				DeviceChangedHandler eOld;
-				DeviceChangedHandler eNew;
+				DeviceChangedHandler oldHandler;
+				DeviceChangedHandler newHandler;
 				do{
-					eOld = e;
-					eNew = (DeviceChangedHandler) Delegate.Remove(eOld, value);
-				}while(eOld != System.Threading.Interlocked.CompareExchange(ref e, eNew, eOld));
+					oldHandler = m_deviceArrived;
+					newHandler = (DeviceChangedHandler) Delegate.Remove(oldHandler, value);
+				}while(oldHandler != System.Threading.Interlocked.CompareExchange(ref m_deviceArrived, newHandler, oldHandler));
 			}
 		}
 
-		private DeviceChangedHandler f;
+		private DeviceChangedHandler m_deviceRemoved;
 
 		public event DeviceChangedHandler DeviceRemoved
 		{
 			add
 			{
-				DeviceChangedHandler fOld;
-				DeviceChangedHandler fNew;
+				DeviceChangedHandler oldHandler;
+				DeviceChangedHandler newHandler;
 				do{
-					fOld = f;
-					fNew = (DeviceChangedHandler) Delegate.Combine(fOld, value);
-				}while(fOld != System.Threading.Interlocked.CompareExchange(ref f, fNew, fOld));
+					oldHandler = m_deviceRemoved;
+					newHandler = (DeviceChangedHandler) Delegate.Combine(oldHandler, value);
+				}while(oldHandler != System.Threading.Interlocked.CompareExchange(ref m_deviceRemoved, newHandler, oldHandler));
 			}
 
 			remove
 			{
-				DeviceChangedHandler fOld;
-				DeviceChangedHandler fNew;
+				DeviceChangedHandler oldHandler;
+				DeviceChangedHandler newHandler;
 				do{
-					fOld = f;
-					fNew = (DeviceChangedHandler) Delegate.Remove(fOld, value);
-				}while(fOld != System.Threading.Interlocked.CompareExchange(ref f, fNew, fOld));
+					oldHandler = m_deviceRemoved;
+					newHandler = (DeviceChangedHandler) Delegate.Remove(oldHandler, value);
+				}while(oldHandler != System.Threading.Interlocked.CompareExchange(ref m_deviceRemoved, newHandler, oldHandler));
 			}
 		}
 
@@ -683,7 +683,7 @@ namespace PortLibrary
 		{
 			// Handlers are read once into a local copy, so a removal on another thread between the
 			// null check and the call cannot leave a null delegate to invoke.
-			DeviceChangedHandler handler = e;
+			DeviceChangedHandler handler = m_deviceArrived;
 			if (handler != null)
 			{
 				handler (portName);
@@ -692,7 +692,7 @@ namespace PortLibrary
 
 		private void m_msgRS232_DeviceRemoved (string portName)
 		{
-			DeviceChangedHandler handler = f;
+			DeviceChangedHandler handler = m_deviceRemoved;
 			if (handler != null)
 			{
 				handler (portName);
