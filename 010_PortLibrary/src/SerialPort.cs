@@ -782,7 +782,7 @@ namespace PortLibrary
 			// Only the interval timeout is set, and the total read and write timeouts are zero. A
 			// read therefore ends once the gap between two bytes exceeds the timeout in
 			// milliseconds. A timeout of 0 turns interval timeouts off.
-			timeouts.readIntervalTimeout = (uint)timeout;
+			timeouts.readIntervalTimeout = timeout;
 			timeouts.readTotalTimeoutMultiplier = timeouts.readTotalTimeoutConstant = 0;
 			timeouts.writeTotalTimeoutMultiplier = timeouts.writeTotalTimeoutConstant = 0;
 			if (SetCommTimeouts (m_portHandle, ref timeouts) == false)
@@ -814,26 +814,26 @@ namespace PortLibrary
 			some members are irrelevant for devices that do not support particular features. 
 			For example, devices that do not support Xon/Xoff protocol ignore the XoffChar and XonChar members.
 			*/
-			DCB dcby = new DCB();
+			DCB dcb = new DCB();
 			// DCBLength is set before BuildCommDCB so the structure size is known to the call.
-			dcby.DCBLength = (uint) Marshal.SizeOf (dcby);
+			dcb.DCBLength = (uint) Marshal.SizeOf (dcb);
 			// This string first fills in defaults for the fields this method leaves alone, such as
 			// flow control. Baud, data bits, stop bits and parity are then overwritten below.
-			if( BuildCommDCB ("baud=1200 parity=N data=8 stop=1", ref dcby) == false)
+			if( BuildCommDCB ("baud=1200 parity=N data=8 stop=1", ref dcb) == false)
 			{
 				m_LastError = "Can not build DCB settings for current port. Please, check COM port settings.";
 				return E_FAIL;
 			}
 
 			// The LineSpeed value is used directly as the baud rate.
-			dcby.BaudRate = (uint)serSettings.baud;
-			dcby.ByteSize = (byte)serSettings.dataBits;
+			dcb.BaudRate = (uint)serSettings.baud;
+			dcb.ByteSize = (byte)serSettings.dataBits;
 
 			// Fill in the members of the DCB relevant to the kind of input and output we are doing.
-			dcby.StopBits = serSettings.stopBit;
-			dcby.Parity = serSettings.parity;
+			dcb.StopBits = serSettings.stopBit;
+			dcb.Parity = serSettings.parity;
 			// Set the new comm state, based on the new DCB.
-			if (SetCommState (m_portHandle, ref dcby) == false)
+			if (SetCommState (m_portHandle, ref dcb) == false)
 			{
 				m_LastError = "Can not apply settings for current port. Please, check COM port settings.";
 				return E_FAIL;
