@@ -85,9 +85,8 @@ namespace PortLibrary
         {
             List<string> result = new List<string>();
 
-            string subKey = m_ComPortsRegistryPath;
             // A missing key gives an empty array rather than an exception.
-            RegistryKey key = Registry.LocalMachine.OpenSubKey(subKey);
+            RegistryKey key = Registry.LocalMachine.OpenSubKey(m_ComPortsRegistryPath);
 
             if (key != null)
             {
@@ -136,9 +135,7 @@ namespace PortLibrary
                 // A thread that ended on its own cannot start again, so a new one takes its place.
                 if (m_monitorThread == null || !m_monitorThread.IsAlive)
                 {
-                    ThreadStart ts = new ThreadStart(MonitorThread);
-
-                    m_monitorThread = new Thread(ts);
+                    m_monitorThread = new Thread(new ThreadStart(MonitorThread));
                     // This is a background thread, so a blocked registry wait never keeps the
                     // process alive at exit.
                     m_monitorThread.IsBackground = true;
@@ -199,9 +196,9 @@ namespace PortLibrary
                         // private hkey SafeHandle and then that handle's raw handle field. If
                         // either field is not found the lookup throws, and the catch below leaves
                         // key at zero.
-                        object rkh = typeof(RegistryKey).InvokeMember("hkey", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.GetField, null, m_monitorKey, null);
+                        object keyHandle = typeof(RegistryKey).InvokeMember("hkey", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.GetField, null, m_monitorKey, null);
 
-                        key = (IntPtr)typeof(SafeHandle).InvokeMember("handle", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.GetField, null, rkh, null);
+                        key = (IntPtr)typeof(SafeHandle).InvokeMember("handle", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.GetField, null, keyHandle, null);
                     }
                 }
             }
