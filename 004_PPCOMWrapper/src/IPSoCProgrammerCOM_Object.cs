@@ -10,7 +10,7 @@ namespace PP_COM_Wrapper;
 /// early-bound calls would reach the wrong server method.
 /// </summary>
 [System.Runtime.InteropServices.ComImport]
-[System.Runtime.InteropServices.TypeLibType((short)4288)]
+[System.Runtime.InteropServices.TypeLibType(4288)]
 [System.Runtime.InteropServices.Guid("F0210235-145B-4FEF-858A-E88314D43B5E")]
 public interface IPSoCProgrammerCOM_Object {
 	/// <summary>
