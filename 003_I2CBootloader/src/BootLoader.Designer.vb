@@ -44,7 +44,7 @@ Option Explicit On
 	Public WithEvents Frame2 As System.Windows.Forms.GroupBox
 	Public CommonDialog1Open As System.Windows.Forms.OpenFileDialog
 	Public WithEvents MSComm1 As AxMSCommLib.AxMSComm
-	Public WithEvents Timer_Renamed As System.Windows.Forms.Timer
+	Public WithEvents WaitTimer As System.Windows.Forms.Timer
 	Public WithEvents _StatusBar_Panel1 As System.Windows.Forms.ToolStripStatusLabel
 	Public WithEvents _StatusBar_Panel2 As System.Windows.Forms.ToolStripStatusLabel
 	Public WithEvents _StatusBar_Panel3 As System.Windows.Forms.ToolStripStatusLabel
@@ -84,7 +84,7 @@ Option Explicit On
 		Me.CmdSerialPort = New System.Windows.Forms.Button
 		Me.MSComm1 = New AxMSCommLib.AxMSComm
 		Me.CommonDialog1Open = New System.Windows.Forms.OpenFileDialog
-		Me.Timer_Renamed = New System.Windows.Forms.Timer(Me.components)
+		Me.WaitTimer = New System.Windows.Forms.Timer(Me.components)
 		Me.StatusBar = New System.Windows.Forms.StatusStrip
 		Me._StatusBar_Panel1 = New System.Windows.Forms.ToolStripStatusLabel
 		Me._StatusBar_Panel2 = New System.Windows.Forms.ToolStripStatusLabel
@@ -446,10 +446,10 @@ Option Explicit On
 		Me.MSComm1.Size = New System.Drawing.Size(38, 38)
 		Me.MSComm1.TabIndex = 27
 		'
-		'Timer_Renamed
+		'WaitTimer
 		'
-		Me.Timer_Renamed.Enabled = True
-		Me.Timer_Renamed.Interval = 20
+		Me.WaitTimer.Enabled = True
+		Me.WaitTimer.Interval = 20
 		'
 		'StatusBar
 		'

@@ -297,7 +297,7 @@ CmdWrBlock_Click_Error:
 
 		' The designer enables the timer, so it is stopped here to keep a stray tick from setting
 		' Timeout.
-		Timer_Renamed.Enabled = False
+		WaitTimer.Enabled = False
 
 		FlagBootloaderEntered = False
 
@@ -466,9 +466,9 @@ CmdWrBlock_Click_Error:
 	''' DelayMs must be at least 1, because the timer rejects smaller intervals.
 	''' </summary>
 	Sub Delay(ByVal DelayMs As Integer)
-		Timer_Renamed.Interval = DelayMs
+		WaitTimer.Interval = DelayMs
 		Timeout = False
-		Timer_Renamed.Enabled = True
+		WaitTimer.Enabled = True
 
 		Do
 			Application.DoEvents()
@@ -536,7 +536,7 @@ CmdWrBlock_Click_Error:
 					If InputValue = Checksum - (Int(Checksum / 256) * 256) Then
 						' A valid frame stops the 5 s timeout so SendCommand's wait loop ends on
 						' ResponseReceived, not on Timeout.
-						Timer_Renamed.Enabled = False
+						WaitTimer.Enabled = False
 						ResponseReceived = True
 					Else
 						StatusBar.Items(0).Text = "Communication Error"
@@ -553,8 +553,8 @@ CmdWrBlock_Click_Error:
 	''' <summary>
 	''' The timer is used one-shot: each tick disables it and flags the timeout.
 	''' </summary>
-	Private Sub Timer_Renamed_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer_Renamed.Tick
-		Timer_Renamed.Enabled = False
+	Private Sub WaitTimer_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles WaitTimer.Tick
+		WaitTimer.Enabled = False
 		Timeout = True
 	End Sub
 	''' <summary>
@@ -646,15 +646,15 @@ CmdWrBlock_Click_Error:
 	''' pass. It returns 1 on timeout and 0 when a reply was received. Callers set StatusText first,
 	''' because the frame hex is appended to it.
 	''' </summary>
-	Function SendCommand(ByVal Command_Renamed As Byte, ByVal DataCount As Byte, ByRef CommandBuffer() As Byte) As Byte
+	Function SendCommand(ByVal Command As Byte, ByVal DataCount As Byte, ByRef CommandBuffer() As Byte) As Byte
 		Dim i As Byte
 		Dim Checksum As Short
 		Dim InputString As String
 		TxBuffer(0) = &HFF
 		TxBuffer(1) = 1
 		TxBuffer(2) = CByte(DataCount + 1)
-		TxBuffer(3) = Command_Renamed
-		LastSentCommand = Command_Renamed
+		TxBuffer(3) = Command
+		LastSentCommand = Command
 
 		If DataCount <> 0 Then
 			For i = 0 To DataCount - 1
@@ -682,10 +682,10 @@ CmdWrBlock_Click_Error:
 		TextBox1.Refresh()
 
 		' This shares the one timer with Delay, so the two waits must never overlap.
-		Timer_Renamed.Interval = 5000
+		WaitTimer.Interval = 5000
 		Timeout = False
 		ResponseReceived = False
-		Timer_Renamed.Enabled = True
+		WaitTimer.Enabled = True
 
 		' DoEvents lets OnComm and the timer tick run, and it also lets other buttons be clicked
 		' while waiting.
