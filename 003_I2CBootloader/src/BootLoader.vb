@@ -23,7 +23,7 @@ Friend Class BootLoader
 	Dim ChecksumBlock As Short
 	Dim RecordNum As Short
 	Dim DataPointer As Integer 'used to parse the Command recordsfrom the file
-	Dim OutputString As String 'used to parse the Command recordsfrom the file
+	Dim BootFileText As String 'used to parse the Command recordsfrom the file
 	Dim EventObject As Integer
 
 	Dim TxBuffer(85) As Byte 'Transmit Buffer used to message to and fro device
@@ -167,7 +167,7 @@ CmdExit_Click_Error:
 
 	Private Sub CmdWrChecksum_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdWrChecksum.Click
 		Dim i As Short
-		Dim Byte1 As Byte
+		Dim BootError As Byte
 		On Error GoTo CmdWrChecksum_Click_Error
 		TextBox1.AppendText(">Write Checksum Blk " & ControlChars.CrLf)
 
@@ -191,7 +191,7 @@ CmdExit_Click_Error:
 			End If
 			i = i + 1
 		End While
-		Byte1 = WriteChecksum()
+		BootError = WriteChecksum()
 
 CmdWrChecksum_Click_Exit:
 		Exit Sub
@@ -357,10 +357,10 @@ CmdWrBlock_Click_Error:
 	End Sub
 
 	''' <summary>
-	''' Reads the boot file's text into OutputString, shows its path and parses it.
+	''' Reads the boot file's text into BootFileText, shows its path and parses it.
 	''' </summary>
 	Friend Sub OpenBootFile(ByVal FileName As String)
-		OutputString = System.IO.File.ReadAllText(FileName)
+		BootFileText = System.IO.File.ReadAllText(FileName)
 		LblFileName.Text = FileName
 		FileParser()
 	End Sub
@@ -372,7 +372,7 @@ CmdWrBlock_Click_Error:
 	''' </summary>
 	Private Sub FileParser()
 		Dim BlockNumber As Short
-		Dim Byte1() As Byte
+		Dim RecordBytes() As Byte
 		Dim i, j As Short
 
 		TxtStartBlock.Text = ""
@@ -386,42 +386,42 @@ CmdWrBlock_Click_Error:
 
 
 		' A file that does not start with FF is rejected.
-		If Mid(OutputString, 1, 2) <> "FF" Then
+		If Mid(BootFileText, 1, 2) <> "FF" Then
 			FlagFileParsing = False
 			Exit Sub
 		End If
 
 
-		EnterBootloaderRecord = Mid(OutputString, 1, 20)
+		EnterBootloaderRecord = Mid(BootFileText, 1, 20)
 
 		' Position 23 skips the 20-character enter record and its CR LF.
 		DataPointer = 23
 		RecordNum = 0
 		'Read the hex file and store each record in the bootloader array
-		While DataPointer < Len(OutputString)
+		While DataPointer < Len(BootFileText)
 			'Looking for a CR at the end of a Data Record
-			If Asc(Mid(OutputString, DataPointer, 1)) = 13 Then
+			If Asc(Mid(BootFileText, DataPointer, 1)) = 13 Then
 				'Locate Start of next record
 				RecordNum = RecordNum + 1
 				' Skips the CR LF so the next record starts clean. The text must end with CR LF,
 				' or the exit record is never counted and the indexes below shift by one.
 				DataPointer = DataPointer + 2
-				If Mid(OutputString, DataPointer, 1) <> "F" Or Mid(OutputString, DataPointer, 1) <> "F" Then
-					If DataPointer < Len(OutputString) Then
+				If Mid(BootFileText, DataPointer, 1) <> "F" Or Mid(BootFileText, DataPointer, 1) <> "F" Then
+					If DataPointer < Len(BootFileText) Then
 						FlagFileParsing = False
 						Exit Sub
 					End If
 				End If
 			End If
-			BootloaderRecords(RecordNum) = BootloaderRecords(RecordNum) & Mid(OutputString, DataPointer, 1)
+			BootloaderRecords(RecordNum) = BootloaderRecords(RecordNum) & Mid(BootFileText, DataPointer, 1)
 			DataPointer = DataPointer + 1
 		End While
 
 
 		For i = 0 To RecordNum - 1
-			Byte1 = Utilities.HexToBytes(BootloaderRecords(i))
-			For j = LBound(Byte1) To UBound(Byte1)
-				BootloaderPackets(i, j) = Byte1(j)
+			RecordBytes = Utilities.HexToBytes(BootloaderRecords(i))
+			For j = LBound(RecordBytes) To UBound(RecordBytes)
+				BootloaderPackets(i, j) = RecordBytes(j)
 			Next
 		Next i
 
@@ -649,7 +649,7 @@ CmdWrBlock_Click_Error:
 	Function SendCommand(ByVal Command As Byte, ByVal DataCount As Byte, ByRef CommandBuffer() As Byte) As Byte
 		Dim i As Byte
 		Dim Checksum As Short
-		Dim InputString As String
+		Dim TxString As String
 		TxBuffer(0) = &HFF
 		TxBuffer(1) = 1
 		TxBuffer(2) = CByte(DataCount + 1)
@@ -670,13 +670,13 @@ CmdWrBlock_Click_Error:
 		Next i
 
 		TxBuffer(DataCount + 4) = Checksum - (Int(Checksum / 256) * 256)
-		InputString = ""
+		TxString = ""
 		For i = 0 To DataCount + 4
-			InputString = InputString & Chr(TxBuffer(i))
+			TxString = TxString & Chr(TxBuffer(i))
 			StatusText = StatusText & Hex(TxBuffer(i)) & " "
 		Next i
 
-		MSComm1.Output = InputString
+		MSComm1.Output = TxString
 
 		TextBox1.AppendText(StatusText & vbCrLf)
 		TextBox1.Refresh()
@@ -702,22 +702,22 @@ CmdWrBlock_Click_Error:
 		End If
 	End Function
 	''' <summary>
-	''' BlockNumber is an index into BootloaderRecords, not the block number held inside the record.
+	''' RecordIndex is an index into BootloaderRecords, not the block number held inside the record.
 	''' </summary>
-	Function WriteBlock(ByVal BlockNumber As Short) As Byte
+	Function WriteBlock(ByVal RecordIndex As Short) As Byte
 		Dim Response As Byte
 
-		Dim BlockNum As UInt32 = Val("&H" & Mid(BootloaderRecords(BlockNumber), 21, 4))
-		Dim BlockNumberStr As String = Mid(BootloaderRecords(BlockNumber), 21, 4)
+		Dim BlockNum As UInt32 = Val("&H" & Mid(BootloaderRecords(RecordIndex), 21, 4))
+		Dim BlockNumberStr As String = Mid(BootloaderRecords(RecordIndex), 21, 4)
 
 
 		StatusBar.Items(0).Text = "Writing Block " & BlockNumberStr & "..."
 		StatusBar.Refresh()
 
-		StatusText = "Attempting to Write Block " & Mid(BootloaderRecords(BlockNumber), 21, 4) & vbCrLf & BootloaderRecords(BlockNumber) & vbCrLf
+		StatusText = "Attempting to Write Block " & Mid(BootloaderRecords(RecordIndex), 21, 4) & vbCrLf & BootloaderRecords(RecordIndex) & vbCrLf
 		TextBox1.AppendText(StatusText)
 
-		Dim Data() As Byte = Utilities.HexToBytes(BootloaderRecords(BlockNumber))
+		Dim Data() As Byte = Utilities.HexToBytes(BootloaderRecords(RecordIndex))
 		' Each data record is 78 bytes, which is 156 hex characters.
 		Response = WriteToSlave(GbSlaveAddress, Data, 78)
 		If Response = 1 Then
