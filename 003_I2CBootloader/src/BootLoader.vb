@@ -302,19 +302,19 @@ CmdWrBlock_Click_Error:
 		FlagBootloaderEntered = False
 
 		'Setup the port
-		MSComm1.CommPort = (1)
+		MSComm1.CommPort = 1
 		MSComm1.Settings = "19200,N,8,1"
 		' One character per read and one event per character are what the OnComm state machine
 		' expects.
-		MSComm1.InputLen = (1)
-		MSComm1.RThreshold = (1)
+		MSComm1.InputLen = 1
+		MSComm1.RThreshold = 1
 
 	End Sub
 
 	Private Sub CmdSerialPort_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdSerialPort.Click
 		If CmdSerialPort.Text = "Open Port" Then
 			' The combo items are COM1 to COM4 in order, so index + 1 is the port number.
-			MSComm1.CommPort = (ComboSerialPort.SelectedIndex + 1)
+			MSComm1.CommPort = ComboSerialPort.SelectedIndex + 1
 			MSComm1.PortOpen = True
 			StatusBar.Items(1).Text = "OPEN"
 			CmdSerialPort.Text = "Close Port"
@@ -431,9 +431,9 @@ CmdWrBlock_Click_Error:
 		ChecksumRecord = BootloaderRecords(RecordNum - 2)
 
 		'Enter device Bootload Records and check for potential errors
-		StartBlock = Val("&H" & (Mid(BootloaderRecords(0), 21, 4)))
+		StartBlock = Val("&H" & Mid(BootloaderRecords(0), 21, 4))
 		' Characters 21–24 of a record hold its block number in hex.
-		EndBlock = Val("&H" & (Mid(BootloaderRecords(RecordNum - 3), 21, 4)))
+		EndBlock = Val("&H" & Mid(BootloaderRecords(RecordNum - 3), 21, 4))
 
 		LblRange.Text = "Range: " & Hex(StartBlock) & " - " & Hex(EndBlock)
 
