@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.Drawing;
 using System.Drawing.Drawing2D;
-using JTAG_BUS_CONTROL;
 using System.IO;
 using System.Xml;
 
@@ -669,8 +668,8 @@ namespace JTAG_BUS_CONTROL
             //allign dialog at the middle of parent window
             FormDeviceSettings.StartPosition = FormStartPosition.Manual;
             Point ParentLeftTopCornerPoint = this.Parent.FindForm().Location;
-            int FSetX = ParentLeftTopCornerPoint.X + (int)(this.Parent.FindForm().Width/2) - (int)(FormDeviceSettings.Width/2);
-            int FSetY = this.Parent.FindForm().Location.Y + (int)(this.Parent.FindForm().Height / 2) - (int)(FormDeviceSettings.Height / 2);
+            int FSetX = ParentLeftTopCornerPoint.X + this.Parent.FindForm().Width/2 - FormDeviceSettings.Width/2;
+            int FSetY = this.Parent.FindForm().Location.Y + this.Parent.FindForm().Height / 2 - FormDeviceSettings.Height / 2;
             FormDeviceSettings.Location = new Point(FSetX, FSetY);
 
             FormDeviceSettings.Controls.Add(buttonOk);
@@ -1005,7 +1004,7 @@ namespace JTAG_BUS_CONTROL
 
             // The pen width is about Height/85, with a minimum of 1. For example, Height=170 gives
             // 2.
-            int penWidth = (int)(this.Height / 85);
+            int penWidth = this.Height / 85;
             if (penWidth == 0)
             {
                 penWidth = 1;
