@@ -109,11 +109,9 @@ namespace JTAG_BUS_CONTROL
         // CONTROL'S PUBLIC METHODS
         public JTAG_BUS() : base()
         {
-            int i = 0;
             for (int j = 0; j < DeviceMaxLenght; ++j)
             {
-                i = j + 1;
-                DS[j].Name = "DEVICE " + i.ToString();
+                DS[j].Name = "DEVICE " + (j + 1).ToString();
             }
         }
 
@@ -191,9 +189,7 @@ namespace JTAG_BUS_CONTROL
         // CONTROL'S PRIVATE METHODS
         int CalcPercentInPixel(int Height, int Percent)
         {
-            int percentInPixels;
-            percentInPixels = Convert.ToInt32(Convert.ToDouble(Height) * (Convert.ToDouble(Percent) / 100));
-            return percentInPixels;
+            return Convert.ToInt32(Convert.ToDouble(Height) * (Convert.ToDouble(Percent) / 100));
         }
 
         /// <summary>
@@ -203,10 +199,8 @@ namespace JTAG_BUS_CONTROL
         /// </summary>
         int CalcWidth(int Quantity)
         {
-            int width = 0;
-            width = CalcPercentInPixel(Height, startIndent) + CalcPercentInPixel(Height, endIndent) +
+            return CalcPercentInPixel(Height, startIndent) + CalcPercentInPixel(Height, endIndent) +
                 Quantity * CalcPercentInPixel(Height, rectWidth) + ((Quantity - 1) * (CalcPercentInPixel(Height, rectIndent)));
-            return width;
         }
 
         /// <summary>
@@ -296,7 +290,6 @@ namespace JTAG_BUS_CONTROL
         protected void onMouseDown(Object sender, MouseEventArgs e)
         {
             Point MP = new Point(e.X, e.Y);
-            int i = 0;
             int j;
             switch (e.Button)
             {
@@ -305,10 +298,9 @@ namespace JTAG_BUS_CONTROL
                     // wins, and a click outside all boxes leaves the selection unchanged.
                     for (j = 0; j < DeviceCount; j++)
                     {
-                        i = j;
                         if (gp[j].IsVisible(MP))
                         {
-                            DeviceSelected = i;
+                            DeviceSelected = j;
                         }
                     }
                     break;
@@ -320,15 +312,13 @@ namespace JTAG_BUS_CONTROL
         protected override void OnMouseDoubleClick(MouseEventArgs e)
         {
             Point MP = new Point(e.X, e.Y);
-            int i = 0;
             // Uses the same painted-path hit test as a left click. A double-click on a box opens
             // its properties dialog.
             for (int j = 0; j < DeviceCount; j++)
             {
-                i = j;
                 if (gp[j].IsVisible(MP))
                 {
-                    CreateDevicePropertiesForm(i);
+                    CreateDevicePropertiesForm(j);
                 }
             }
             base.OnMouseDoubleClick(e);
@@ -848,8 +838,7 @@ namespace JTAG_BUS_CONTROL
                 }
                 catch (Exception e)
                 {
-                    IndexOutOfRangeException excObj = new IndexOutOfRangeException();
-                    if (e.GetType() == excObj.GetType())
+                    if (e.GetType() == typeof(IndexOutOfRangeException))
                     {
                         return -2;
                     }
@@ -883,8 +872,7 @@ namespace JTAG_BUS_CONTROL
         /// </summary>
         string FormatNumber(long number)
         {
-            String Result = string.Format("{0,4}", number);
-            return Result;
+            return string.Format("{0,4}", number);
         }
 
 
@@ -1021,8 +1009,7 @@ namespace JTAG_BUS_CONTROL
             bool isSelcted = false;
 
             String message = "JTAG Devices Detected: ";
-            int val = DeviceCount;
-            TextString = message + val.ToString();
+            TextString = message + DeviceCount.ToString();
 
             int iFontSize = CalcPercentInPixel(ty, textCaptureSize);
             if (iFontSize < 1)
