@@ -1046,7 +1046,7 @@ namespace JTAG_BUS_CONTROL
 
             // The right-hand return line is inset by the pen width so the stroke is not clipped at
             // the control's edge.
-            int tempVal = Width - penWidth;
+            int returnLineX = Width - penWidth;
 
             if (DeviceCount != 0)
             {
@@ -1128,8 +1128,8 @@ namespace JTAG_BUS_CONTROL
             {
                 PointF[] pfs9;
                 pfs9 = new PointF[2];
-                pfs9[0] = new PointF(tempVal, iPolyFigureHeight2 + iPolyFigureY2 - (iPolyFigureHeight2 / 2));
-                pfs9[1] = new PointF(tempVal, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
+                pfs9[0] = new PointF(returnLineX, iPolyFigureHeight2 + iPolyFigureY2 - (iPolyFigureHeight2 / 2));
+                pfs9[1] = new PointF(returnLineX, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
                 e.Graphics.DrawLines(rect, pfs9);
 
 
@@ -1137,7 +1137,7 @@ namespace JTAG_BUS_CONTROL
                 PointF[] pfs10;
                 pfs10 = new PointF[2];
                 pfs10[0] = new PointF(iPolyFigureX2, iPolyFigureHeight2 + iPolyFigureY2 - (iPolyFigureHeight2 / 2));
-                pfs10[1] = new PointF(tempVal, iPolyFigureHeight2 + iPolyFigureY2 - (iPolyFigureHeight2 / 2));
+                pfs10[1] = new PointF(returnLineX, iPolyFigureHeight2 + iPolyFigureY2 - (iPolyFigureHeight2 / 2));
                 e.Graphics.DrawLines(rect, pfs10);
             }
 
@@ -1145,8 +1145,8 @@ namespace JTAG_BUS_CONTROL
             {
                 PointF[] pfs11;
                 pfs11 = new PointF[2];
-                pfs11[0] = new PointF(tempVal, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
-                pfs11[1] = new PointF(tempVal - iEndIndent, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
+                pfs11[0] = new PointF(returnLineX, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
+                pfs11[1] = new PointF(returnLineX - iEndIndent, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
                 e.Graphics.DrawLines(rect, pfs11);
             }
 
@@ -1155,7 +1155,7 @@ namespace JTAG_BUS_CONTROL
                 PointF[] pfs12;
                 pfs12 = new PointF[2];
                 pfs12[0] = new PointF(iStartIndent + iRectWidth, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
-                pfs12[1] = new PointF(tempVal, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
+                pfs12[1] = new PointF(returnLineX, iPolyFigureHeight1 + iPolyFigureY1 - (iPolyFigureHeight1 / 2));
                 e.Graphics.DrawLines(rect, pfs12);
             }
 
@@ -1220,7 +1220,7 @@ namespace JTAG_BUS_CONTROL
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold);
 
                 // Measure string.
-                int tempLength = (int)e.Graphics.MeasureString(TextString, font).Width;
+                int irLabelWidth = (int)e.Graphics.MeasureString(TextString, font).Width;
 
                 float_x = x + iTextRectIRX;
                 float_y = iRectStartPos - (iRectHeight / 2) + iTextRectIRY;
@@ -1232,7 +1232,7 @@ namespace JTAG_BUS_CONTROL
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold | FontStyle.Underline);
 
                 e.Graphics.DrawString(TextString, font, drawBrush3,
-                    float_x + tempLength - CalcPercentInPixel(tempLength, 12),
+                    float_x + irLabelWidth - CalcPercentInPixel(irLabelWidth, 12),
                     float_y, strFormat);
 
 
@@ -1246,7 +1246,7 @@ namespace JTAG_BUS_CONTROL
                 font.Dispose();
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold);
 
-                int tempLength1 = (int)e.Graphics.MeasureString(TextString, font).Width;
+                int drLabelWidth = (int)e.Graphics.MeasureString(TextString, font).Width;
 
                 float_x = x + iTextRectDRX;
                 float_y = iRectStartPos - (iRectHeight / 2) + iTextRectDRY;
@@ -1259,7 +1259,7 @@ namespace JTAG_BUS_CONTROL
                 font = new Font("Courier New", iTextRectIRSize, FontStyle.Bold | FontStyle.Underline);
 
                 e.Graphics.DrawString(TextString, font, drawBrush3,
-                    float_x + tempLength - CalcPercentInPixel(tempLength1, 12),
+                    float_x + irLabelWidth - CalcPercentInPixel(drLabelWidth, 12),
                     float_y, strFormat);
 
 
@@ -1344,36 +1344,36 @@ namespace JTAG_BUS_CONTROL
 
 
                 //--------
-                PointF[] pfsLineTDO;
-                pfsLineTDO = new PointF[2];
-                pfsLineTDO[0] = new PointF(x, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
-                pfsLineTDO[1] = new PointF(x - iLineTMSWidth, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
+                PointF[] pfsLineTMS;
+                pfsLineTMS = new PointF[2];
+                pfsLineTMS[0] = new PointF(x, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
+                pfsLineTMS[1] = new PointF(x - iLineTMSWidth, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
 
-                e.Graphics.DrawLines(rect, pfsLineTDO);
+                e.Graphics.DrawLines(rect, pfsLineTMS);
 
 
-                PointF[] pfsLineTDO1;
-                pfsLineTDO1 = new PointF[2];
-                pfsLineTDO1[0] = new PointF(x - iLineTMSWidth, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
-                pfsLineTDO1[1] = new PointF(x - iLineTMSWidth, iPolyFigureTMSY1 + iPolyFigureTMSHeight1 - (iPolyFigureTMSHeight1 / 2));
+                PointF[] pfsLineTMS1;
+                pfsLineTMS1 = new PointF[2];
+                pfsLineTMS1[0] = new PointF(x - iLineTMSWidth, iRectStartPos - (iRectHeight / 2) + iLineTMSStartPos);
+                pfsLineTMS1[1] = new PointF(x - iLineTMSWidth, iPolyFigureTMSY1 + iPolyFigureTMSHeight1 - (iPolyFigureTMSHeight1 / 2));
 
-                e.Graphics.DrawLines(rect, pfsLineTDO1);
+                e.Graphics.DrawLines(rect, pfsLineTMS1);
 
                 //-----------------------------
-                PointF[] pfsLineTDO2;
-                pfsLineTDO2 = new PointF[2];
-                pfsLineTDO2[0] = new PointF(x, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
-                pfsLineTDO2[1] = new PointF(x - iLineTCKWidth, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
+                PointF[] pfsLineTCK;
+                pfsLineTCK = new PointF[2];
+                pfsLineTCK[0] = new PointF(x, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
+                pfsLineTCK[1] = new PointF(x - iLineTCKWidth, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
 
-                e.Graphics.DrawLines(rect, pfsLineTDO2);
+                e.Graphics.DrawLines(rect, pfsLineTCK);
 
 
-                PointF[] pfsLineTDO3;
-                pfsLineTDO3 = new PointF[2];
-                pfsLineTDO3[0] = new PointF(x - iLineTCKWidth, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
-                pfsLineTDO3[1] = new PointF(x - iLineTCKWidth, iPolyFigureTCKY1 + iPolyFigureTCKHeight1 - (iPolyFigureTCKHeight1 / 2));
+                PointF[] pfsLineTCK1;
+                pfsLineTCK1 = new PointF[2];
+                pfsLineTCK1[0] = new PointF(x - iLineTCKWidth, iRectStartPos - (iRectHeight / 2) + iLineTCKStartPos);
+                pfsLineTCK1[1] = new PointF(x - iLineTCKWidth, iPolyFigureTCKY1 + iPolyFigureTCKHeight1 - (iPolyFigureTCKHeight1 / 2));
 
-                e.Graphics.DrawLines(rect, pfsLineTDO3);
+                e.Graphics.DrawLines(rect, pfsLineTCK1);
                 //--------
                 drawBrush2.Dispose();
                 drawBrush3.Dispose();
@@ -1407,14 +1407,14 @@ namespace JTAG_BUS_CONTROL
             if ((DeviceSelected != -1) && (isSelcted == false))
             {
                 // Create solid brush.
-                SolidBrush blueBrush = new SolidBrush(System.Drawing.Color.FromArgb(64, System.Drawing.Color.Red));
+                SolidBrush selectionBrush = new SolidBrush(System.Drawing.Color.FromArgb(64, System.Drawing.Color.Red));
 
                 Pen penSel0 = new Pen(Color.Red, penWidth);
 
                 e.Graphics.DrawPath(penSel0, gp[i1]);
-                e.Graphics.FillPath(blueBrush, gp[i1]);
+                e.Graphics.FillPath(selectionBrush, gp[i1]);
                 penSel0.Dispose();
-                blueBrush.Dispose();
+                selectionBrush.Dispose();
 
                 isSelcted = true;
             }
@@ -1431,15 +1431,15 @@ namespace JTAG_BUS_CONTROL
             {
                 Color gray = Color.FromArgb(128, Color.Gray);
                 // Create a hatch brush with a translucent foreground color.
-                HatchBrush blueBrush = new HatchBrush(System.Drawing.Drawing2D.HatchStyle.Percent70, gray, Color.Transparent);
+                HatchBrush hatchBrush = new HatchBrush(System.Drawing.Drawing2D.HatchStyle.Percent70, gray, Color.Transparent);
                 System.Drawing.Drawing2D.GraphicsPath gp1 = new System.Drawing.Drawing2D.GraphicsPath();
 
                 gp1.Dispose();
                 gp1 = Create(0, 0, Width, Height, 1);
-                e.Graphics.FillPath(blueBrush, gp1);
+                e.Graphics.FillPath(hatchBrush, gp1);
                 gp1.Dispose();
 
-                blueBrush.Dispose();
+                hatchBrush.Dispose();
             }
 
             base.OnPaint(e);
