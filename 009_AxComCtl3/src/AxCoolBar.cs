@@ -72,7 +72,7 @@ public class AxCoolBar : AxHost
             {
             	throw new AxHost.InvalidActiveXStateException("Picture", AxHost.ActiveXInvokeKind.PropertyGet);
             }
-            return ((System.Drawing.Image)(AxHost.GetPictureFromIPicture(ocx.Picture)));
+            return AxHost.GetPictureFromIPicture(ocx.Picture);
         }
         set
         {
@@ -413,7 +413,7 @@ public class AxCoolBar : AxHost
             {
             	throw new AxHost.InvalidActiveXStateException("MouseIcon", AxHost.ActiveXInvokeKind.PropertyGet);
             }
-            return ((System.Drawing.Image)(AxHost.GetPictureFromIPicture(ocx.MouseIcon)));
+            return AxHost.GetPictureFromIPicture(ocx.MouseIcon);
         }
         set
         {
