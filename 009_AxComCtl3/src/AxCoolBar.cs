@@ -898,8 +898,7 @@ public class AxCoolBar : AxHost
 
         public virtual void Resize()
         {
-            System.EventArgs e = new System.EventArgs();
-            parent.RaiseOnResizeEvent(parent, e);
+            parent.RaiseOnResizeEvent(parent, new System.EventArgs());
         }
 
         /// <summary>
@@ -907,38 +906,32 @@ public class AxCoolBar : AxHost
         /// </summary>
         public virtual void MouseMove(short button, short shift, float x, float y)
         {
-            AxComCtl3.__CoolBar_MouseMoveEvent e = new AxComCtl3.__CoolBar_MouseMoveEvent(button, shift, x, y);
-            parent.RaiseOnMouseMoveEvent(parent, e);
+            parent.RaiseOnMouseMoveEvent(parent, new AxComCtl3.__CoolBar_MouseMoveEvent(button, shift, x, y));
         }
 
         public virtual void MouseDown(short button, short shift, float x, float y)
         {
-            AxComCtl3.__CoolBar_MouseDownEvent e = new AxComCtl3.__CoolBar_MouseDownEvent(button, shift, x, y);
-            parent.RaiseOnMouseDownEvent(parent, e);
+            parent.RaiseOnMouseDownEvent(parent, new AxComCtl3.__CoolBar_MouseDownEvent(button, shift, x, y));
         }
 
         public virtual void MouseUp(short button, short shift, float x, float y)
         {
-            AxComCtl3.__CoolBar_MouseUpEvent e = new AxComCtl3.__CoolBar_MouseUpEvent(button, shift, x, y);
-            parent.RaiseOnMouseUpEvent(parent, e);
+            parent.RaiseOnMouseUpEvent(parent, new AxComCtl3.__CoolBar_MouseUpEvent(button, shift, x, y));
         }
 
         public virtual void Click()
         {
-            System.EventArgs e = new System.EventArgs();
-            parent.RaiseOnClickEvent(parent, e);
+            parent.RaiseOnClickEvent(parent, new System.EventArgs());
         }
 
         public virtual void DblClick()
         {
-            System.EventArgs e = new System.EventArgs();
-            parent.RaiseOnDblClick(parent, e);
+            parent.RaiseOnDblClick(parent, new System.EventArgs());
         }
 
         public virtual void HeightChanged(float newHeight)
         {
-            AxComCtl3.__CoolBar_HeightChangedEvent e = new AxComCtl3.__CoolBar_HeightChangedEvent(newHeight);
-            parent.RaiseOnHeightChanged(parent, e);
+            parent.RaiseOnHeightChanged(parent, new AxComCtl3.__CoolBar_HeightChangedEvent(newHeight));
         }
 
     }
